@@ -93,7 +93,7 @@ Partial Public Class Zenvilix128
     ''' </remarks>
     Public Const UriRegexPatternTagBody As String =
         "[0-3]" & "\." &
-        "[1][2][0-7]|[1][0-1][0-9]|[1-9][0-9]|[0][0][1-9]" & "\." &
+        "(?:[1][2][0-7]|[1][0-1][0-9]|[1-9][0-9]|[0][0][1-9])" & "\." &
         "[0-9]{10}"
     ''' <summary>
     ''' Defines a complete regular expression pattern for this class's tag

@@ -69,6 +69,29 @@ Public Class CoreClientControl
 #Region "cstor"
 
     ''' <summary>
+    ''' Bound of the observation queue; LogObservation refuses once it is full.
+    ''' </summary>
+    Private Const OBSERVATION_QUEUE_SIZE As Integer = 256
+
+    ''' <summary>
+    ''' EndPointName names the client endpoint in the application configuration; SerialNumber is
+    ''' the station's activation key. Start begins connecting.
+    ''' </summary>
+    Public Sub New(EndPointName As String, SerialNumber As String)
+        m_EndPoint = EndPointName
+        m_SerialNumber = Base64Encode(SerialNumber)
+        m_AuthResponse = New CoreAuthResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
+        m_StationStatus = New StationStatus
+        m_Restart = New ManualResetEvent(False)
+        m_NewStationStatus = New ManualResetEvent(False)
+        m_NewTagStore = New ManualResetEvent(False)
+        m_TagStore = New TagObservationStore
+        m_ObservationQueue = New BlockingQueue(Of Observation)(OBSERVATION_QUEUE_SIZE)
+        m_ClientInstanceContext = New InstanceContext(New CoreCallbackHandler)
+        m_Client = New CoreClient(m_ClientInstanceContext, m_EndPoint)
+    End Sub
+
+    ''' <summary>
     ''' Returns Nothing when encoding fails, for example on a Nothing input. Example: "AB"
     ''' encodes to "QUI=".
     ''' </summary>

@@ -228,7 +228,7 @@ Partial Public Class Observation
 	End Sub
 
 	Public Sub New(ByVal Timestamp As DateTime, ByVal EPCData As EPCEncoding, ByVal Antenna As Integer, ByVal ObsType As ObservationType, ByVal UserId As String)
-		Me.New(Timestamp, EPCData, Nothing, Antenna, ObsType, UserId)
+		Me.New(Timestamp, EPCData.GetHexStringFull, Nothing, Antenna, ObsType, UserId, 0, Nothing)
 	End Sub
 
 	Public Overrides Function ToString() As String

@@ -196,6 +196,6 @@ Partial Public Class RFIDTagReadInfo
 	End Sub
 
 	Public Sub New(ByVal Timestamp As DateTime, ByVal EPCData As EPCEncoding, ByVal Antenna As Integer, ByVal ObsType As ObservationType)
-		Me.New(Timestamp, EPCData, Nothing, Antenna, ObsType)
+		Me.New(Timestamp, EPCData.GetHexStringFull, Nothing, Nothing, Antenna, ObsType, 0, Nothing, 0, Nothing, Nothing, 0)
 	End Sub
 End Class

@@ -111,7 +111,7 @@ Public Class CabineTrackCoreService
 	Friend Shared Function InternalAuthenticateStation(ActivationKey As String) As CoreAuthResponse
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim ClientIP As String = GetClientIP()
-		Dim CoreResp As New CoreAuthResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreAuthResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster
 		' Note that the connection is not cached, but is completely removed when we do cutover of the connection for the
 		' service.
@@ -119,8 +119,8 @@ Public Class CabineTrackCoreService
 			If TryCoreDBConnect(cnx) Then
 				StnMaster = GetStationByActivationKey(cnx, ActivationKey)
 				If StnMaster.IsError Then
-					If StnMaster.ErrCode = ErrorCode.NoRecordsFound Then
-						CoreResp.SetError(ErrorCode.SessionNotLoggedOnError, "Please Activate Station (N/F)")
+					If StnMaster.ErrCode = ErrorCode.NotFound Then
+						CoreResp.SetError(ErrorCode.NotAuthorized, "Please Activate Station (N/F)")
 						AppLogger.LogMsg(LogLevel.Error,
 									"An Attempt was made to validate a station at [{0}] by activation key '{1}' but this key is not found in configuration",
 									ClientIP, ActivationKey)
@@ -128,7 +128,7 @@ Public Class CabineTrackCoreService
 						CoreResp.SetError(StnMaster.ErrCode, StnMaster.ErrMsg)
 					End If
 				ElseIf String.IsNullOrEmpty(StnMaster.LicenseKey) Then
-					CoreResp.SetError(ErrorCode.SessionNotLoggedOnError, "Please Activate Station (N/F)")
+					CoreResp.SetError(ErrorCode.NotAuthorized, "Please Activate Station (N/F)")
 				Else
 
 					Dim l As CryptoLicense = New CryptoLicense(StnMaster.LicenseKey, CoreLicense_PublicKey)
@@ -151,7 +151,7 @@ Public Class CabineTrackCoreService
 						StnMaster.AuthToken = CoreResp.AuthToken
 						AppLogger.LogMsg(LogLevel.Debug, "AuthToken issued for Station: {0}", StnMaster.Name)
 						If Not UpdateMappedStationStatus(cnx, StnMaster) Then
-							CoreResp.SetError(ErrorCode.SqlError, "Unable to Login Station.")
+							CoreResp.SetError(ErrorCode.DatabaseError, "Unable to Login Station.")
 						Else
 							'Authentication and mapping successful.  Return the core response with success
 							AppLogger.LogMsg(LogLevel.Debug,
@@ -162,13 +162,13 @@ Public Class CabineTrackCoreService
 									"What we got from the client at [{0}] with IP of [{1}] and License [{2}]",
 									ClientIP,
 									ActivationKey, StnMaster.LicenseKey)
-						CoreResp.SetError(ErrorCode.LicenseError, "Please Activate Station")
+						CoreResp.SetError(ErrorCode.InvalidActivationKey, "Please Activate Station")
 					End If
 				End If
 				AppLogger.LogMsg(LogLevel.Debug, "Raising Connection Change Event for {0}, IsError {1}.", StnMaster.Name, StnMaster.IsError.ToString)
 				RaiseEvent ClientConnectionChanged(StnMaster, Not StnMaster.IsError)
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -214,7 +214,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim fSuccess As Boolean = True
 		Dim ErrMsg As String = String.Empty
@@ -248,13 +248,17 @@ Public Class CabineTrackCoreService
 							AppLogger.LogMsg(LogLevel.Debug, "Core Station LogObservation Executing")
 							fSuccess = InsertObservation(cmd, TagData, Obs, ErrMsg)
 						Else
-							CoreResp.SetError(ErrorCode.SqlError, ErrMsg)
+							CoreResp.SetError(ErrorCode.DatabaseError, ErrMsg)
 						End If
 
 						If fSuccess Then
 							Try
 								stran.Commit()
 								CoreResp.ClearError()
+								Dim TagRead As New RFIDTagReadInfo(Obs.ObservationTime, Obs.EPCData, Obs.SerializedTID, Obs.StationName, Obs.Antenna,
+																   RFIDTagReadInfo.ObservationType.Unknown, Obs.ErrorCode, Obs.Code1, 0, Nothing, Nothing, CInt(Val(Obs.Portal)))
+								TagRead.SetObsType(Obs.ObsTypeAsCode)
+								RaiseEvent RFIDTagRead(TagRead)
 							Catch ex As Exception
 								AppLogger.LogMsg(LogLevel.Error, "Error {0} Committing 'LogObservation' Transaction. Transaction Rollback", ex.Message)
 								Try
@@ -267,7 +271,7 @@ Public Class CabineTrackCoreService
 						Else
 							Try
 								AppLogger.LogMsg(LogLevel.Debug, "No Changes Made.  Rollback LogObservation Transaction")
-								CoreResp.SetError(ErrorCode.SqlError, ErrMsg)
+								CoreResp.SetError(ErrorCode.DatabaseError, ErrMsg)
 								stran.Rollback()
 							Catch ex2 As Exception
 								AppLogger.LogMsg(LogLevel.Error, "Error {0} Rolling Back 'LogObservation' Transaction", ex2.Message)
@@ -277,7 +281,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Could not Connect to Core Data Source")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Could not Connect to Core Data Source")
 			End If
 			If cnx.State = ConnectionState.Open Then cnx.Close()
 		End Using
@@ -289,14 +293,14 @@ Public Class CabineTrackCoreService
 	End Function
 
 	Public Function LogInitialization(AuthToken As String, Obs As Observation) As CoreResponse Implements ICoreService.LogInitialization
-		Return InternalLogObservation(AuthToken, Obs)
+		Return InternalLogInitialization(AuthToken, Obs)
 	End Function
 
 	Public Function InternalLogInitialization(AuthToken As String, Init As Observation) As CoreResponse
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim fSuccess As Boolean = True
 		Using cnx As New SqlConnection(CoreDBConnect)
@@ -336,7 +340,7 @@ Public Class CabineTrackCoreService
 							End Try
 						Else
 							Try
-								CoreResp.SetError(ErrorCode.SqlError, "Error Logging Initialization Information")
+								CoreResp.SetError(ErrorCode.DatabaseError, "Error Logging Initialization Information")
 								stran.Rollback()
 							Catch ex2 As Exception
 								AppLogger.LogMsg(LogLevel.Error, "Error {0} Rolling Back 'LogInitialization' Transaction", ex2.Message)
@@ -346,7 +350,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Could not Connect to Core Data Source")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Could not Connect to Core Data Source")
 			End If
 		End Using
 		Sw.Stop()
@@ -357,11 +361,19 @@ Public Class CabineTrackCoreService
 	End Function
 
 	Public Function LogScanObservation(AuthToken As String, Obs As Observation) As ScanObservationResponse Implements ICoreService.LogScanObservation
-		Return Nothing
+		With InternalLogObservation(AuthToken, Obs)
+			Return New ScanObservationResponse(.ErrCode, .ErrMsg)
+		End With
 	End Function
 
 	Public Function LogPortalObservation(AuthToken As String, ObsList As List(Of Observation)) As lstScanObservationResponse Implements ICoreService.LogPortalObservation
-		Return Nothing
+		Dim Resp As New lstScanObservationResponse()
+		For Each Obs In ObsList
+			With InternalLogObservation(AuthToken, Obs)
+				If .IsError Then Resp.SetError(.ErrCode, .ErrMsg)
+			End With
+		Next
+		Return Resp
 	End Function
 
 #End Region 'Observations
@@ -375,7 +387,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim fSuccess As Boolean = True
 		' Note that the connection is not cached, but is completely removed when we do cutover of the connection for the
@@ -415,7 +427,7 @@ Public Class CabineTrackCoreService
 							End Try
 						Else
 							Try
-								CoreResp.SetError(ErrorCode.SqlError, "Error Inserting TableMaster Information")
+								CoreResp.SetError(ErrorCode.DatabaseError, "Error Inserting TableMaster Information")
 								stran.Rollback()
 							Catch ex2 As Exception
 								AppLogger.LogMsg(LogLevel.Error, "Error {0} Rolling Back 'TableMaster_Insert' Transaction", ex2.Message)
@@ -425,7 +437,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Could not Connect to Core Data Source")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Could not Connect to Core Data Source")
 			End If
 			If cnx.State = ConnectionState.Open Then cnx.Close()
 		End Using
@@ -443,7 +455,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim fSuccess As Boolean = True
 		' Note that the connection is not cached, but is completely removed when we do cutover of the connection for the
@@ -483,7 +495,7 @@ Public Class CabineTrackCoreService
 							End Try
 						Else
 							Try
-								CoreResp.SetError(ErrorCode.SqlError, "Error Updating TableMaster Information")
+								CoreResp.SetError(ErrorCode.DatabaseError, "Error Updating TableMaster Information")
 								stran.Rollback()
 							Catch ex2 As Exception
 								AppLogger.LogMsg(LogLevel.Error, "Error {0} Rolling Back TableMaster Update Transaction", ex2.Message)
@@ -493,7 +505,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Could not Connect to Core Data Source")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Could not Connect to Core Data Source")
 			End If
 			If cnx.State = ConnectionState.Open Then cnx.Close()
 		End Using
@@ -512,7 +524,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim ErrMsg As String = String.Empty
 
@@ -528,11 +540,11 @@ Public Class CabineTrackCoreService
 					Else
 						RaiseEvent ClientTransactionReceived(StnMaster, "TableMaster_GetByRecordId")
 						If Not GetTableMaster(cnx, RecordId, ErrMsg, CoreResp.TableMasterList) Then
-							CoreResp.SetError(ErrorCode.SqlError, "Unable to Execute TableMaster_GetByRecordId Query")
+							CoreResp.SetError(ErrorCode.DatabaseError, "Unable to Execute TableMaster_GetByRecordId Query")
 						Else
 							'Check the result count..
 							If CoreResp.TableMasterList.Count < 1 Then
-								CoreResp.SetError(ErrorCode.NoRecordsFound, "No TableMaster Records Found.")
+								CoreResp.SetError(ErrorCode.NotFound, "No TableMaster Records Found.")
 							Else
 								CoreResp.ClearError()
 							End If
@@ -540,7 +552,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -555,7 +567,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim ErrMsg As String = String.Empty
 
@@ -571,11 +583,11 @@ Public Class CabineTrackCoreService
 					Else
 						RaiseEvent ClientTransactionReceived(StnMaster, "TableMaster_GetByTableName")
 						If Not GetTableMaster(cnx, TableName, ErrMsg, CoreResp.TableMasterList) Then
-							CoreResp.SetError(ErrorCode.SqlError, "Unable to Execute TableMaster_GetByTableName Query")
+							CoreResp.SetError(ErrorCode.DatabaseError, "Unable to Execute TableMaster_GetByTableName Query")
 						Else
 							'Check the result count..
 							If CoreResp.TableMasterList.Count < 1 Then
-								CoreResp.SetError(ErrorCode.NoRecordsFound, "No TableMaster Records Found.")
+								CoreResp.SetError(ErrorCode.NotFound, "No TableMaster Records Found.")
 							Else
 								CoreResp.ClearError()
 							End If
@@ -583,7 +595,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -598,7 +610,7 @@ Public Class CabineTrackCoreService
 
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreTableMasterResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim ErrMsg As String = String.Empty
 
@@ -614,11 +626,11 @@ Public Class CabineTrackCoreService
 					Else
 						RaiseEvent ClientTransactionReceived(StnMaster, "TableMaster_GetAll")
 						If Not GetTableMaster(cnx, ErrMsg, CoreResp.TableMasterList) Then
-							CoreResp.SetError(ErrorCode.SqlError, "Unable to Execute TableMaster_GetAll Query")
+							CoreResp.SetError(ErrorCode.DatabaseError, "Unable to Execute TableMaster_GetAll Query")
 						Else
 							'Check the result count..
 							If CoreResp.TableMasterList.Count < 1 Then
-								CoreResp.SetError(ErrorCode.NoRecordsFound, "No TableMaster Records Found.")
+								CoreResp.SetError(ErrorCode.NotFound, "No TableMaster Records Found.")
 							Else
 								CoreResp.ClearError()
 							End If
@@ -626,7 +638,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -644,7 +656,7 @@ Public Class CabineTrackCoreService
 	Friend Shared Function InternalSetStationStatus(AuthToken As String, Status As RenleTro.CabineTrack.Zenvilix.Core.StationStatus) As CoreResponse
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		GetClientIP()
-		Dim CoreResp As New CoreResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New CoreResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster
 		' Note that the connection is not cached, but is completely removed when we do cutover of the connection for the
 		' service.
@@ -661,7 +673,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -679,7 +691,7 @@ Public Class CabineTrackCoreService
 	Public Function GetStationActivity(AuthToken As String, Station As String) As RFIDTagReadInfoResponse Implements ICoreService.GetStationActivity
 		Dim Sw As Stopwatch = Stopwatch.StartNew
 		Dim IpAddress As String = GetClientIP()
-		Dim CoreResp As New RFIDTagReadInfoResponse(ErrorCode.UndefinedError, "Unknown Authentication Fault")
+		Dim CoreResp As New RFIDTagReadInfoResponse(ErrorCode.Unknown, "Unknown Authentication Fault")
 		Dim StnMaster As StationMaster = Nothing
 		Dim fSuccess As Boolean = False
 
@@ -697,11 +709,11 @@ Public Class CabineTrackCoreService
 						AppLogger.LogMsg(LogLevel.Debug, "List of Activities: GetRFIDTags Count: {0} Sucess: {1}",
 											  CoreResp.RFIDTagReadInfoList.Count.ToString, fSuccess.ToString)
 						If Not fSuccess Then
-							CoreResp.SetError(ErrorCode.SqlError, "Unable to Execute GetRFIDTags_All Query")
+							CoreResp.SetError(ErrorCode.DatabaseError, "Unable to Execute GetRFIDTags_All Query")
 						Else
 							'Check the result count..
 							If CoreResp.RFIDTagReadInfoList.Count < 1 Then
-								CoreResp.SetError(ErrorCode.NoRecordsFound, "No GetRFIDTags_All Records Found.")
+								CoreResp.SetError(ErrorCode.NotFound, "No GetRFIDTags_All Records Found.")
 							Else
 								CoreResp.ClearError()
 							End If
@@ -709,7 +721,7 @@ Public Class CabineTrackCoreService
 					End If
 				End If
 			Else
-				CoreResp.SetError(ErrorCode.SqlError, "Cannot Connect to Core DB")
+				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
 		End Using
 		Sw.Stop()
@@ -1364,7 +1376,7 @@ Public Class CabineTrackCoreService
 	''' <remarks></remarks>
 	Friend Shared Function GetStationByActivationKey(cnx As SqlConnection, ActivationKey As String) As StationMaster
 
-		Dim StnMaster As New StationMaster(ErrorCode.UnknownStation, "Unknown Station")
+		Dim StnMaster As New StationMaster(ErrorCode.InvalidStationNumber, "Unknown Station")
 
 		Try
 			Using cmd As SqlCommand = cnx.CreateCommand
@@ -1393,13 +1405,13 @@ Public Class CabineTrackCoreService
 							.StationType = SqlConnectionManager.GetStringValue(rdr("StationType"), Nothing, False)
 						End With
 					Else
-						StnMaster.SetError(ErrorCode.SessionNotLoggedOnError, "Station Not Found")
+						StnMaster.SetError(ErrorCode.NotAuthorized, "Station Not Found")
 					End If
 				End Using
 			End Using
 		Catch ex As Exception
 			AppLogger.LogMsg(LogLevel.Error, "Error Getting the Station Information by Activation Key - Exception: {0}", ex)
-			StnMaster.SetError(ErrorCode.SqlError, ex.Message)
+			StnMaster.SetError(ErrorCode.DatabaseError, ex.Message)
 		End Try
 		Return StnMaster
 	End Function
@@ -1413,7 +1425,7 @@ Public Class CabineTrackCoreService
 	''' <remarks></remarks>
 	Private Shared Function GetStationByAuth(cnx As SqlConnection, AuthToken As String) As StationMaster
 
-		Dim StnMaster As New StationMaster(ErrorCode.UnknownStation, "Unknown Station")
+		Dim StnMaster As New StationMaster(ErrorCode.InvalidStationNumber, "Unknown Station")
 
 		Try
 			Using cmd As SqlCommand = cnx.CreateCommand
@@ -1440,7 +1452,7 @@ Public Class CabineTrackCoreService
 							.TagMgrDupTime = SqlConnectionManager.GetIntegerValue(rdr("TagMgrDupTime"), 0)
 						End With
 					Else
-						StnMaster = New StationMaster(ErrorCode.SessionNotLoggedOnError, "Station Not Logged On")
+						StnMaster = New StationMaster(ErrorCode.NotAuthorized, "Station Not Logged On")
 					End If
 				End Using
 			End Using
@@ -1962,6 +1974,29 @@ Public Class CabineTrackCoreService
 		Return fIsSuccess
 	End Function
 
+	''' <summary>
+	''' Every tag type string in TagTypeMaster, in RecordId order; Nothing on failure.
+	''' </summary>
+	Friend Shared Function GetAllTagTypes() As List(Of String)
+		Dim TagTypes As New List(Of String)
+		Using cnx As New SqlConnection(CoreDBConnect)
+			If Not TryCoreDBConnect(cnx) Then Return Nothing
+			Try
+				Using cmd As New SqlCommand("SELECT TagTypeString FROM [TagTypeMaster] ORDER BY RecordId", cnx)
+					Using rdr As SqlDataReader = cmd.ExecuteReader
+						While rdr.Read
+							TagTypes.Add(SqlConnectionManager.GetStringValue(rdr("TagTypeString"), "", False))
+						End While
+					End Using
+				End Using
+			Catch ex As Exception
+				AppLogger.LogMsg(LogLevel.Error, "Error getting TagType List Information {0}", ex.Message)
+				Return Nothing
+			End Try
+		End Using
+		Return TagTypes
+	End Function
+
 	Friend Shared Function TryConnect(ConnectionString As String)
 		Dim fOpenSuccess As Boolean = False
 		Using cnx As New SqlConnection(ConnectionString)
@@ -2005,7 +2040,7 @@ Public Class CabineTrackCoreService
 			ErrMsg = ex.Message
 			AppLogger.LogMsg(LogLevel.Error, "TryCoreDBConnect: {0}", ex.Message)
 		End Try
-		Select Case cnx.Database
+		Select Case cnx.DataSource
 			Case App.Configuration.SQLCabineTrackDataSource
 				SetServiceStatus(cnCabineTrackServer, fConnect, ErrMsg)
 			Case App.Configuration.SQLCustomerDataSource
@@ -2017,7 +2052,7 @@ Public Class CabineTrackCoreService
 
 	Friend Shared Function GetClientIP() As String
 		Return TryCast(OperationContext.Current.IncomingMessageProperties(RemoteEndpointMessageProperty.Name),
-								 RemoteEndpointMessageProperty).Address
+								 RemoteEndpointMessageProperty)?.Address
 	End Function
 
 #End Region 'DB Query Functions

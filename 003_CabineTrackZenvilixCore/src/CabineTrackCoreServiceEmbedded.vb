@@ -24,25 +24,27 @@ Public Class CabineTrackCoreServiceEmbedded
     ''' SetStationStatus expect.
     ''' </summary>
     Public Function AuthenticateStation(ActivationKey As String) As CoreAuthResponse Implements ICoreServiceEmbedded.AuthenticateStation
-        Return CabineTrackCoreService.AuthenticateStation(ActivationKey)
+        Return CabineTrackCoreService.InternalAuthenticateStation(ActivationKey)
 
     End Function
 
     Public Sub StationLogOff(AuthToken As String) Implements ICoreServiceEmbedded.StationLogOff
-        CabineTrackCoreService.StationLogOff(AuthToken)
+        CabineTrackCoreService.InternalStationLogOff(AuthToken)
     End Sub
 
     Public Function LogObservation(AuthToken As String, Obs As Observation) As CoreResponse Implements ICoreServiceEmbedded.LogObservation
-        Return CabineTrackCoreService.LogObservation(AuthToken, Obs)
+        Return CabineTrackCoreService.InternalLogObservation(AuthToken, Obs)
     End Function
 
     Public Function LogScanObservation(AuthToken As String, Obs As Observation) As ScanObservationResponse Implements ICoreServiceEmbedded.LogScanObservation
-        Throw New NotImplementedException
+        With CabineTrackCoreService.InternalLogObservation(AuthToken, Obs)
+            Return New ScanObservationResponse(.ErrCode, .ErrMsg)
+        End With
     End Function
 
 
     Public Function SetStationStatus(AuthToken As String, Status As StationStatus) As CoreResponse Implements ICoreServiceEmbedded.SetStationStatus
-        Return CabineTrackCoreService.SetStationStatus(AuthToken, Status)
+        Return CabineTrackCoreService.InternalSetStationStatus(AuthToken, Status)
     End Function
 
     Public Function GetTagTypeByID(TagTypeID As Integer) As String Implements ICoreServiceEmbedded.GetTagTypeByID
@@ -50,6 +52,6 @@ Public Class CabineTrackCoreServiceEmbedded
     End Function
 
     Public Function GetAllTagTypes() As List(Of String) Implements ICoreServiceEmbedded.GetAllTagTypes
-        Throw New NotImplementedException()
+        Return CabineTrackCoreService.GetAllTagTypes()
     End Function
 End Class

@@ -118,7 +118,7 @@ Public Class CabineTrackCoreUIService
         Dim llStationMaster As List(Of StationMaster) = Nothing
         ' Returns Nothing rather than an empty list when the lookup fails, so callers can tell a
         ' failure from no stations.
-        If Not CabineTrackCoreService.GetStations(llStationMaster) Then
+        If Not CabineTrackCoreService.GetStationMasterList(llStationMaster) Then
             Return Nothing
         End If
 
@@ -127,7 +127,7 @@ Public Class CabineTrackCoreUIService
     End Function
 
     Public Function InsertStation(StnMaster As StationMaster) As Boolean Implements ICoreUIService.InsertStation
-        Return CabineTrackCoreService.InsertStationMaster(StnMaster)
+        Return CabineTrackCoreService.InsertStation(StnMaster)
 
     End Function
 
@@ -143,14 +143,14 @@ Public Class CabineTrackCoreUIService
     Public Function GetAntennaMasterList(StationName As String) As System.Collections.Generic.List(Of AntennaMaster) Implements ICoreUIService.GetAntennaMasterList
         Dim lllAntMstrs As List(Of AntennaMaster) = Nothing
         ' Nothing means the lookup failed. An empty list means the station has no antennas.
-        If Not CabineTrackCoreService.GetAntennaMasterList(StationName, lllAntMstrs) Then
+        If Not CabineTrackCoreService.GetAntennaListByStation(StationName, lllAntMstrs) Then
             Return Nothing
         End If
         Return lllAntMstrs
     End Function
 
     Public Function GetAntennaMasterByStationAndAntID(StationName As String, AntId As Integer) As AntennaMaster Implements ICoreUIService.GetAntennaMasterByStationAndAntID
-        Return CabineTrackCoreService.GetAntennaMaster(StationName, AntId)
+        Return CabineTrackCoreService.GetAntennaIDPortal(StationName, AntId)
     End Function
 
     Public Function UpdateAntennaMaster(AntMstr As AntennaMaster) As Boolean Implements ICoreUIService.UpdateAntennaMaster
@@ -158,11 +158,11 @@ Public Class CabineTrackCoreUIService
     End Function
 
     Public Function InsertAntennaMaster(AntMstr As AntennaMaster) As Boolean Implements ICoreUIService.InsertAntennaMaster
-        Return CabineTrackCoreService.InsertAntennaMaster(AntMstr)
+        Return CabineTrackCoreService.AddAntenna(AntMstr)
     End Function
 
     Public Function DeleteAntennaMaster(StnName As String, AntId As Integer) As Boolean Implements ICoreUIService.DeleteAntennaMaster
-        Return CabineTrackCoreService.DeleteAntennaMaster(StnName, AntId)
+        Return CabineTrackCoreService.DeleteAntenna(StnName, AntId)
     End Function
 
     Private Sub RegisterCallbackHandler(o As ICoreUIServiceEvents)

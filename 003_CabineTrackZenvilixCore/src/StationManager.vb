@@ -223,13 +223,13 @@ Public Class StationManager
         Dim RetVal As Boolean = False
         Try
 
-            If CabineTrackCoreService.Initialize() Then
+            If CabineTrackCoreService.ClearAllMappedStationStatus() Then
 
                 'Get a reference to the list of Payment Stations from the Core Service
                 Dim Stations As List(Of StationMaster) = Nothing
                 ' GetStationList fills the ByRef argument. An empty result makes initialization
                 ' fail and be retried.
-                CabineTrackCoreService.GetStationList(Stations)
+                CabineTrackCoreService.GetStationMasterList(Stations)
 
                 'Setup StationInfo List according to the Station Master List
                 If Stations.Count > 0 Then
@@ -271,7 +271,7 @@ Public Class StationManager
 
                 'Create new copy of list Manager's Stations...
                 Dim NewStnMasterList As List(Of StationMaster) = Nothing
-                CabineTrackCoreService.GetStationList(NewStnMasterList)
+                CabineTrackCoreService.GetStationMasterList(NewStnMasterList)
 
                 'Sync mStnInfoList contents with the Manger's Station List...
                 'Find StationInfo objects that are NOT in the Manager's Station List and put them in DeleteList...
@@ -310,7 +310,7 @@ Public Class StationManager
                     ' Deletes run before adds. A name that is still present was matched above, so
                     ' it is never removed and re-added.
                     mStnInfoList.Remove(DeleteStnInfo)
-                    RaiseEvent StationChanged(StationEventType.Deleted, DeleteStnInfo)
+                    RaiseEvent StationChanged(StationEventType.Removed, DeleteStnInfo)
                 Next
 
                 'Add new Stations to mStnInfoList...
@@ -367,7 +367,7 @@ Public Class StationManager
             Do While mStnInfoList.Count > 0
                 ' Deleted is raised while the station is still in the list. Handlers that look it
                 ' up still find it.
-                RaiseEvent StationChanged(StationEventType.Deleted, mStnInfoList(0))
+                RaiseEvent StationChanged(StationEventType.Removed, mStnInfoList(0))
                 mStnInfoList.RemoveAt(0)
             Loop
         End SyncLock
@@ -438,13 +438,13 @@ Public Class StationManager
                 If StnStatusEvent.IsEnabledChanged Or
                    StnStatusEvent.IsRunningChanged Then
                     'Fire the StationStatus change event...
-                    RaiseEvent StationChanged(StationEventType.StatusUpdate, StationObj)
+                    RaiseEvent StationChanged(StationEventType.StatusChanged, StationObj)
                 End If
                 ' This is independent of the check above, so one update can raise both
                 ' StatusUpdate and LogonUpdate.
                 If StnStatusEvent.IsOnLineChanged Then
                     'Fire the LogonChange event...
-                    RaiseEvent StationChanged(StationEventType.LogonUpdate, StationObj)
+                    RaiseEvent StationChanged(StationEventType.ConnectionStatusChanged, StationObj)
                 End If
 
             End If
@@ -472,7 +472,7 @@ Public Class StationManager
                     'Check for online timeouts on last Tx Time...
                     If StnInfo.IsOnLine AndAlso StnInfo.LastTxTime.CompareTo(dtIdleTimeoutValue) <= 0 Then
                         'Timed out on LastTxTime... (Timeout station)
-                        CabineTrackCoreService.SendAbort(StnInfo.StnMaster)
+                        CabineTrackCoreService.LogOffStation(StnInfo.StnMaster)
 
                         ' A copy is edited so that the stored status still holds the old values
                         ' when the change event is built.
@@ -598,7 +598,7 @@ Public Class StationManager
             Else
                 StationObj.StationLoggedOff()
             End If
-            RaiseEvent StationChanged(StationEventType.LogonUpdate, StationObj)
+            RaiseEvent StationChanged(StationEventType.ConnectionStatusChanged, StationObj)
         Else
             'Could not find station, details could have changed?
             mUpdateStationList.Set()

@@ -54,21 +54,21 @@ Public Class SvcMain
             ' No base addresses are given here, so WCF takes each host's addresses and endpoints
             ' from the application configuration for that service type.
             mCoreHost = New ServiceHost(GetType(CabineTrackCoreService), New Uri() {})
-            mCoreEmbeddedHost = New ServiceHost(GetType(EmbeddedService), New Uri() {})
-            mCoreUIHost = New ServiceHost(GetType(neEmbeddedService), New Uri() {})
+            mCoreEmbeddedHost = New ServiceHost(GetType(CabineTrackCoreServiceEmbedded), New Uri() {})
+            mCoreUIHost = New ServiceHost(GetType(CabineTrackCoreUIService), New Uri() {})
 
 
             'Discovery:
             mCoreHost.Description.Behaviors.Add(New ServiceDiscoveryBehavior())
             ' The discovery behavior and the UDP discovery endpoint must be added before Open, so
             ' that the host answers WS-Discovery probes on the local network.
-            mCoreHost.AddServiceEndpoint(New UdpDiscoveryEndpoint())
+            AddDiscoveryEndpoint(mCoreHost)
             'open the service host
             mCoreHost.Open()
 
             'Discovery:
             mCoreEmbeddedHost.Description.Behaviors.Add(New ServiceDiscoveryBehavior())
-            mCoreEmbeddedHost.AddServiceEndpoint(New UdpDiscoveryEndpoint())
+            AddDiscoveryEndpoint(mCoreEmbeddedHost)
             'open the service host
             mCoreEmbeddedHost.Open()
 
@@ -83,6 +83,18 @@ Public Class SvcMain
 
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Danger, "ERROR: {0}", ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds the UDP discovery endpoint where the runtime has one; Mono's WCF throws here, and the
+    ''' host then opens without discovery.
+    ''' </summary>
+    Private Shared Sub AddDiscoveryEndpoint(Host As ServiceHost)
+        Try
+            Host.AddServiceEndpoint(New UdpDiscoveryEndpoint())
+        Catch ex As Exception
+            AppLogger.LogMsgUncond(LogLevel.Warn, "No discovery endpoint: {0}", ex.Message)
         End Try
     End Sub
 

@@ -170,7 +170,7 @@ Public Class SystemManager
             ' The handler is attached before the first check, so a connection change reported
             ' during that check still reaches DBStateChanged.
             AddHandler CabineTrackCoreService.DBConnectionStateChange, AddressOf DBStateChanged
-            CabineTrackCoreService.DatabaseOnline(GlobalFunctions.FastDBAccessVerify)
+            CabineTrackCoreService.TryConnect(GlobalFunctions.FastDBAccessVerify)
 
             AppLogger.LogMsgUncond(LogLevel.Info, "Loading Station List")
 
@@ -246,13 +246,13 @@ Public Class SystemManager
         For Each poStatus In liStatus
             Select Case poStatus.ServiceName
                 Case DBSRV_DB
-                    poStatus.IsOpen = CabineTrackCoreService.DatabaseOnline(GlobalFunctions.FastDBAccessVerify)
+                    poStatus.IsOpen = CabineTrackCoreService.TryConnect(GlobalFunctions.FastDBAccessVerify)
                     If poStatus.IsOpen Then
                         poStatus.state = ServiceStatus.ServiceState.Connected
                     End If
                     DBStatus.SetState(poStatus.IsOpen, poStatus.ErrMsg)
                 Case DBSRV_HOST
-                    poStatus.IsOpen = CabineTrackCoreService.DatabaseOnline(GlobalFunctions.FastHostAccessVerify)
+                    poStatus.IsOpen = CabineTrackCoreService.TryConnect(GlobalFunctions.FastHostAccessVerify)
                     If poStatus.IsOpen Then
                         poStatus.state = ServiceStatus.ServiceState.Connected
                     End If

@@ -11,6 +11,14 @@ Public Class CoreClient
     Implements RenleTro.CabineTrack.Zenvilix.Core.ICoreService
 
     ''' <summary>
+    ''' Mono's net.tcp duplex channel never completes the close handshake and Close waits out a
+    ''' full minute before it throws, so the session is ended by aborting the channel.
+    ''' </summary>
+    Public Shadows Sub Close()
+        Abort()
+    End Sub
+
+    ''' <summary>
     ''' The InstanceContext must wrap an ICoreServiceEvents implementation such as
     ''' CoreCallbackHandler, because service notifications are delivered to that object rather
     ''' than returned from calls.

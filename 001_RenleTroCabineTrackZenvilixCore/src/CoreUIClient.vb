@@ -10,6 +10,14 @@ Public Class CoreUIClient
     Implements ICoreUIService
 
     ''' <summary>
+    ''' Mono's net.tcp duplex channel never completes the close handshake and Close waits out a
+    ''' full minute before it throws, so the session is ended by aborting the channel.
+    ''' </summary>
+    Public Shadows Sub Close()
+        Abort()
+    End Sub
+
+    ''' <summary>
     ''' Every constructor needs the InstanceContext holding the object that receives server calls.
     ''' </summary>
     Public Sub New(ByVal callbackInstance As InstanceContext)

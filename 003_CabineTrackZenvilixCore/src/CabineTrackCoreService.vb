@@ -1198,7 +1198,7 @@ Public Class CabineTrackCoreService
 							.ObservationTime = SqlConnectionManager.GetDateValue(rdr("ObservationTime"), #1/1/1900#)
 							.EPCData = SqlConnectionManager.GetStringValue(rdr("EPCData"), "", True)
 							.SerializedTID = SqlConnectionManager.GetStringValue(rdr("SerializedTID"), "0", True)
-							.Portal = CInt(SqlConnectionManager.GetStringValue(rdr("Portal"), "", True))
+							.Portal = CInt(SqlConnectionManager.GetStringValue(rdr("Portal"), "0", True))
 							.StationName = SqlConnectionManager.GetStringValue(rdr("StationName"), "", True)
 							.Antenna = SqlConnectionManager.GetIntegerValue(rdr("Antenna"), -1)
 							.SetObsType(SqlConnectionManager.GetStringValue(rdr("ObsType"), "", True))

@@ -41,6 +41,11 @@ Friend Class ControlApp
         End If
     End Sub
 
+''' <summary>True when the console runs in a remote (terminal server) session.</summary>
+    Public Shared Function IsRemoteSession() As Boolean
+        Return SystemInformation.TerminalServerSession
+    End Function
+
     ' Shows whether the application is 64 Bits.
     Public Shared Function IsOS64Bit() As Boolean
         Return IntPtr.Size = 8

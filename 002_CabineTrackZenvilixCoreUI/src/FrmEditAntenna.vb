@@ -28,6 +28,19 @@ Public Class FrmEditAntenna
         End Set
     End Property
 
+''' <summary>
+    ''' AntMaster is the antenna to edit, or Nothing to add one to StationName; AntennaList holds the
+    ''' station's antennas, against which a new ID is checked.
+    ''' </summary>
+    Public Sub New(AntMaster As AntennaMaster, AntennaList As List(Of AntennaMaster), StationName As String, StationList As List(Of StationMaster))
+        InitializeComponent()
+        mAntennaMaster = AntMaster
+        mAntennaList = If(AntennaList, New List(Of AntennaMaster))
+        mStationList = StationList
+        mCurrentAction = If(AntMaster Is Nothing, "Add", "Edit")
+        txtStation.Text = StationName
+    End Sub
+
 #Region " DIALOG EVENT HANDLERS "
 
     Protected Overrides Sub OnLoad(e As EventArgs)

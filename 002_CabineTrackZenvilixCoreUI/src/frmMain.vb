@@ -322,7 +322,7 @@ Public Class frmMain
                     ' never reach the ListChanged branch. New rows come only from the upsert in
                     ' UpdateStnInGrdView.
                     Case StationEventType.Added
-                    Case StationEventType.ListChanged
+                    Case StationEventType.ConnectionStatusChanged
                         UpdateStnConnStatusInGrdView(Station)
                     Case StationEventType.Modified
                         UpdateStnInGrdView(Station)
@@ -557,7 +557,7 @@ Public Class frmMain
         ' dropped. Listed rows move to the top in list order and unlisted rows keep their relative
         ' order below. For example, rows C,A,B with order "B,A" become B,A,C. An ID listed twice
         ' ends at its later position.
-        Dim StationIDs As New List(Of String)(App.Configuration.StationViewOrder.Split(",", StringSplitOptions.RemoveEmptyEntries))
+        Dim StationIDs As New List(Of String)(App.Configuration.StationViewOrder.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
         Dim CurRowIndx As Integer = 0
 
         For Each StationID As String In StationIDs

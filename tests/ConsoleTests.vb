@@ -1,0 +1,158 @@
+Imports System.IO
+Imports System.Text
+Imports System.Threading
+Imports System.Windows.Forms
+Imports CabineTrack.Zenvilix.CoreUI
+Imports RenleTro.CabineTrack.Zenvilix.Core
+Imports Xunit
+Imports UI = CabineTrack.Zenvilix.CoreUI
+
+''' <summary>The console's forms under Xvfb, against the Core service of the fixture.</summary>
+<Collection("Core service")>
+Public Class ConsoleTests
+
+    Public Sub New(Fixture As CoreServiceFixture)
+    End Sub
+
+    ''' <summary>Runs the form's messages until Done answers True or ten seconds pass.</summary>
+    Private Shared Function Pump(Done As Func(Of Boolean)) As Boolean
+        Dim Watch = Stopwatch.StartNew()
+        Do
+            Application.DoEvents()
+            If Done() Then Return True
+            Thread.Sleep(20)
+        Loop While Watch.ElapsedMilliseconds < 10000
+        Return False
+    End Function
+
+    Private Shared Function Key(Text As String) As String
+        Return Convert.ToBase64String(Encoding.UTF8.GetBytes(Text))
+    End Function
+
+    <Fact>
+    Public Sub StationFieldRules()
+        Using Form As New frmEditStation(Nothing, New List(Of StationMaster))
+            Form.Show()
+            Form.txtName.Text = "1st"
+            Assert.False(Form.btnOK.Enabled)
+            Form.txtName.Text = "Dock_1"
+            Assert.True(Form.btnOK.Enabled)
+            Form.txtIPAddress.Text = "10.0.0.256"
+            Assert.False(Form.btnOK.Enabled)
+            Form.txtIPAddress.Text = "10.0.0.6"
+            Assert.True(Form.btnOK.Enabled)
+            Form.rtxActivationKey.Text = Key("Portal|A|B")
+            Assert.False(Form.btnOK.Enabled)
+            Form.rtxActivationKey.Text = "not base64!"
+            Assert.False(Form.btnOK.Enabled)
+            Form.rtxActivationKey.Text = Key("Portal|0042")
+            Assert.True(Form.btnOK.Enabled)
+            Form.rtxLicenseKey.Text = "no spaces allowed"
+            Assert.False(Form.btnOK.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AntennaFieldRulesAndNewAntennaPorts()
+        Using Form As New FrmEditAntenna(Nothing, New List(Of AntennaMaster), "ST1", New List(Of StationMaster))
+            Form.Show()
+            Assert.Equal("Add Antenna", Form.Text)
+            Form.txtAntennaID.Text = "129"
+            Assert.False(Form.btnOK.Enabled)
+            Form.txtAntennaID.Text = "2"
+            Assert.True(Form.btnOK.Enabled)
+            Form.txtPower.Text = "32.6"
+            Assert.False(Form.btnOK.Enabled)
+            Form.txtPower.Text = "30"
+            Form.txtSensitivity.Text = "-71"
+            Assert.False(Form.btnOK.Enabled)
+            Form.txtSensitivity.Text = "-65"
+            Form.txtPortal.Text = "Dock 1"
+            Form.btnOK.PerformClick()
+            Assert.Equal(17, Form.AntMaster.RFIDAntenna)
+            Assert.Equal("ST1", Form.AntMaster.StationName)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StationListFollowsAndSavesTheViewOrder()
+        CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey) VALUES('VA', 'KVA')")
+        CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey) VALUES('VB', 'KVB')")
+        UI.App.Configuration.StationViewOrder = "VB,Gone,VA"
+        Using Form As New frmEditStations
+            Form.Show()
+            Dim Names = Form.lvwStations.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()
+            Assert.Equal({"VB", "VA"}, Names.Take(2))
+            Form.lvwStations.Items(1).Selected = True
+            Form.btnMoveUp.PerformClick()
+            Form.Close()
+        End Using
+        Assert.StartsWith("VA,VB", UI.App.Configuration.StationViewOrder)
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowFollowsTheServiceItsStationsAndSavesItsState()
+        Dim LockFile As String = Path.Combine(Path.GetTempPath(), UI.App.Configuration.ServiceNameHost & ".lock")
+        File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())
+        Dim Form As New frmMain
+        Try
+            Form.Show()
+            Assert.True(Pump(Function() Form.tsslCoreServiceStatus.Text.EndsWith("Online") AndAlso Form.tsslGalaxyTrackDBStatus.Text.EndsWith("Online")))
+            Assert.Equal(CoreUIMsgs.CoreUI_005_CabineTrack_Zenvilix_DB & " - Online", Form.tsslGalaxyTrackDBStatus.Text)
+
+            Dim Callback As New CoreUICallbackHandler
+            Dim Station As New StationInfo(New StationMaster With {.Name = "GRID1", .Description = "grid", .IPAddress = "10.1.1.1"})
+            Dim Row As Func(Of DataGridViewRow) = Function() Form.dgvStationStatus.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) CStr(r.Cells(0).Value) = "GRID1")
+            Callback.StationChanged(StationEventType.Modified, Station)
+            Assert.True(Pump(Function() Row() IsNot Nothing))
+            Assert.Equal(CoreUIMsgs.CoreUI_011_Offline, Row().Cells(3).Value)
+            Station.StnStatus.IsOnLine = True
+            Callback.StationChanged(StationEventType.ConnectionStatusChanged, Station)
+            Assert.True(Pump(Function() CStr(Row().Cells(3).Value) = CoreUIMsgs.CoreUI_010_Online))
+            Station.StnStatus.IsEnabled = True
+            Callback.StationChanged(StationEventType.StatusChanged, Station)
+            Assert.True(Pump(Function() CStr(Row().Cells(4).Value) = CoreUIMsgs.CoreUI_012_Enabled))
+            Callback.StationChanged(StationEventType.Removed, Station)
+            Assert.True(Pump(Function() Row() Is Nothing))
+
+            File.Delete(LockFile)
+            Assert.True(Pump(Function() Form.tsslCoreServiceStatus.Text.EndsWith("Offline")))
+
+            Form.chkKeepWindowOnTop.Checked = True
+            Form.Close()
+        Finally
+            File.Delete(LockFile)
+            Form.Dispose()
+        End Try
+        Dim Saved As New UI.AppConfig
+        Saved.Initialize()
+        Assert.True(Saved.KeepWindowOnTop)
+        Assert.Equal(UI.App.Configuration.Bounds, Saved.Bounds)
+    End Sub
+
+    ''' <summary>Runs in a new application domain, where App's shared constructor reads the file.</summary>
+    Private Shared Sub LoadSettings()
+        AppDomain.CurrentDomain.SetData("ServiceNameHost", UI.App.Configuration.ServiceNameHost)
+    End Sub
+
+    <Fact>
+    Public Sub CorruptSettingsAreSetAsideAndReset()
+        Dim SettingsFile As String = CType(UI.App.Configuration.Provider, Westwind.Utilities.Configuration.ConfigurationFileConfigurationProvider(Of UI.AppConfig)).ConfigurationFile
+        Dim Backups As String = Path.Combine(Path.GetDirectoryName(SettingsFile), "BackupConfig")
+        Dim Kept As String = File.ReadAllText(SettingsFile)
+        Try
+            File.WriteAllText(SettingsFile, "<configuration><AppConfig><add key=")
+            Dim Domain As AppDomain = AppDomain.CreateDomain("settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
+            Domain.DoCallBack(AddressOf LoadSettings)
+            Assert.Equal("CabineTrack-Zenvilix", Domain.GetData("ServiceNameHost"))
+            AppDomain.Unload(Domain)
+            Assert.Contains(Directory.GetFiles(Backups), Function(f) File.ReadAllText(f) = "<configuration><AppConfig><add key=")
+            Dim Reset As New UI.AppConfig
+            Reset.Initialize()
+            Assert.Equal("netPipe_CoreUI", Reset.CoreEndpointName)
+        Finally
+            File.WriteAllText(SettingsFile, Kept)
+        End Try
+    End Sub
+
+End Class

@@ -91,6 +91,28 @@ Public Class ConsoleTests
     End Sub
 
     <Fact>
+    Public Sub AntennaListFollowsTheStationAndSavesTheViewOrder()
+        CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey, StationType) VALUES('AN1', 'KAN1', 'Portal')")
+        For Each Id In {1, 2, 3}
+            CoreServiceFixture.Sql("INSERT INTO [AntennaMaster](StationName, PortalName, AntennaID, RFIDAntenna, Enabled) VALUES('AN1', 'P', @p0, @p0, -1)", Id)
+        Next
+        UI.App.Configuration.AntennaViewOrder = "3,1"
+        Using Form As New frmEditAntennae
+            Form.Show()
+            Assert.False(Form.btnNew.Enabled)
+            Form.cbStationList.SelectedItem = "AN1"
+            Dim Ids = Function() Form.lvwAntennae.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray()
+            Assert.Equal({"3", "1", "2"}, Ids())
+            Assert.True(Form.btnNew.Enabled)
+            Form.lvwAntennae.Items(0).Selected = True
+            Form.btnMoveDown.PerformClick()
+            Assert.Equal({"1", "3", "2"}, Ids())
+            Form.Close()
+        End Using
+        Assert.Equal("1,3,2", UI.App.Configuration.AntennaViewOrder)
+    End Sub
+
+    <Fact>
     Public Sub MainWindowFollowsTheServiceItsStationsAndSavesItsState()
         Dim LockFile As String = Path.Combine(Path.GetTempPath(), UI.App.Configuration.ServiceNameHost & ".lock")
         File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())

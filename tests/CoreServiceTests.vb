@@ -62,6 +62,38 @@ Public Class CoreServiceTests
     End Sub
 
     <Fact>
+    Public Sub ScanAndPortalObservationsAreLogged()
+        Dim Client = CoreServiceFixture.NewClient()
+        Assert.False(Client.LogScanObservation(Token, NewObservation("scan2")).IsError)
+        Assert.False(Client.LogPortalObservation(Token, New List(Of Observation) From {NewObservation("portal"), NewObservation("portal")}).IsError)
+        Assert.Equal(ErrorCode.NotAuthorized, Client.LogPortalObservation("unknown token", New List(Of Observation) From {NewObservation("x")}).ErrCode)
+        Client.Close()
+        Assert.Equal(3, CInt(Sql("SELECT COUNT(*) FROM [ObservationLog] WHERE Code1 IN ('scan2', 'portal')")))
+    End Sub
+
+    <Fact>
+    Public Sub StationControlReportsTheRefusedLicence()
+        ' The control sends its serial Base64-encoded, which is how the activation key is stored.
+        Sql("INSERT INTO [StationMaster](Name, ActivationKey, LicenseKey) VALUES('ST5', @p0, 'LIC-5')", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("serial-5")))
+        Dim Reply As CoreAuthResponse = Nothing
+        Dim Answered As New ManualResetEvent(False)
+        Dim Control As New CoreClientControl("NetTcpBinding_ICoreService", "serial-5")
+        AddHandler Control.AuthenticationChanged, Sub(Sender, Response)
+                                                      Reply = Response
+                                                      Answered.Set()
+                                                  End Sub
+        Control.Start()
+        Try
+            Assert.True(Answered.WaitOne(15000))
+            Assert.Equal(ErrorCode.InvalidActivationKey, Reply.ErrCode)
+            Assert.False(Control.IsConnected)
+            Assert.False(Control.LogObservation(NewObservation("refused"), Nothing))
+        Finally
+            Control.ShutdownWithWait(5000)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LogInitializationWritesTheInitializationLog()
         Dim Client = CoreServiceFixture.NewClient()
             Assert.False(Client.LogInitialization(Token, NewObservation("init1")).IsError)

@@ -319,7 +319,7 @@ Public Class frmMain
             Else
                 Select Case Event_Renamed
                     ' Added events are ignored. Visual Basic cases do not fall through, so they
-                    ' never reach the ListChanged branch. New rows come only from the upsert in
+                    ' never reach the ConnectionStatusChanged branch. New rows come only from the upsert in
                     ' UpdateStnInGrdView.
                     Case StationEventType.Added
                     Case StationEventType.ConnectionStatusChanged

@@ -227,7 +227,7 @@ Public Class StationManager
 
                 'Get a reference to the list of Payment Stations from the Core Service
                 Dim Stations As List(Of StationMaster) = Nothing
-                ' GetStationList fills the ByRef argument. An empty result makes initialization
+                ' GetStationMasterList fills the ByRef argument. An empty result makes initialization
                 ' fail and be retried.
                 CabineTrackCoreService.GetStationMasterList(Stations)
 

@@ -16,6 +16,8 @@ Public Class CoreServiceFixture
     Private ReadOnly DataFolder As String = Path.Combine(Path.GetTempPath(), "cabinetrack-tests-" & Guid.NewGuid().ToString("N"))
     Private SqlServer As Process
     Friend ReadOnly Service As New ServiceUnderTest
+    Private ReadOnly SettingsFile As String = CType(CabineTrack.Zenvilix.CoreUI.App.Configuration.Provider, Westwind.Utilities.Configuration.ConfigurationFileConfigurationProvider(Of CabineTrack.Zenvilix.CoreUI.AppConfig)).ConfigurationFile
+    Private ReadOnly KeptSettings As String = File.ReadAllText(SettingsFile)
 
     Public Sub New()
         StartSqlServer()
@@ -69,7 +71,9 @@ Public Class CoreServiceFixture
         Return New CoreUIClient(New InstanceContext(New CoreUICallbackHandler), "netPipe_CoreUI")
     End Function
 
+    ''' <summary>Stops the service and the SQL stand-in, and puts the console's settings file back.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        File.WriteAllText(SettingsFile, KeptSettings)
         Service.Halt()
         StopSqlServer()
     End Sub

@@ -15,6 +15,7 @@ Public Class AboutBox
             .Text = String.Join(Environment.NewLine, My.Application.Info.ProductName, "Version " & My.Application.Info.Version.ToString(),
                                 My.Application.Info.CompanyName, My.Application.Info.Copyright)}
         Dim OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(273, 112), .Name = "btnOK"}
+        AddHandler OK.Click, Sub(sender, e) Close()
         Controls.AddRange({Info, OK})
         AcceptButton = OK
     End Sub

@@ -177,7 +177,11 @@ Namespace RenleTro.RFID.EPCglobal.TDS
 
         Private Shared Sub FindEncodings(Caller As Reflection.Assembly)
             Dim Assemblies As New List(Of Reflection.Assembly)(AppDomain.CurrentDomain.GetAssemblies())
-            For Each Name In Caller.GetReferencedAssemblies()
+            Dim NewCaller As Boolean
+            SyncLock Searched
+                NewCaller = Searched.Add("caller " & Caller.FullName)
+            End SyncLock
+            For Each Name In If(NewCaller, Caller.GetReferencedAssemblies(), New Reflection.AssemblyName() {})
                 Try
                     Assemblies.Add(Reflection.Assembly.Load(Name))
                 Catch

@@ -8,10 +8,7 @@ Imports System.Windows.Forms
 Namespace DevExpress.Utils
 
     Public Enum FormatType
-        None
-        Numeric
         DateTime
-        Custom
     End Enum
 
     Public Class FormatInfo
@@ -46,7 +43,6 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Enum ButtonPredefines
         Combo
-        Ellipsis
     End Enum
 
     Public Class EditorButton

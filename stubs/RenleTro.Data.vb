@@ -11,7 +11,6 @@ Namespace RenleTro.Data
         Public Shared Function AsSqlParameter(Name As String, Value As Object) As SqlParameter
             If TypeOf Value Is UInt16 Then Value = CInt(Value)
             If TypeOf Value Is UInt32 Then Value = CLng(Value)
-            If TypeOf Value Is UInt64 Then Value = CDec(Value)
             Return New SqlParameter(Name, If(Value, DBNull.Value))
         End Function
 

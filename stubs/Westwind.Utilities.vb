@@ -16,10 +16,13 @@ Namespace Westwind.Utilities.Configuration
 
         Protected MustOverride Function OnCreateDefaultProvider(SectionName As String, ConfigData As Object) As IConfigurationProvider
 
-        ''' <summary>Reads the settings, first writing the defaults when there is no file. A file that cannot be read throws.</summary>
-        Public Sub Initialize(Optional Provider As IConfigurationProvider = Nothing, Optional SectionName As String = Nothing, Optional ConfigData As Object = Nothing)
-            Me.Provider = If(Provider, OnCreateDefaultProvider(If(SectionName, Me.GetType().Name), ConfigData))
-            Me.Provider.Read(Me)
+        ''' <summary>
+        ''' Reads the settings from the section named after the class, first writing the defaults
+        ''' when there is no file. A file that cannot be read throws.
+        ''' </summary>
+        Public Sub Initialize()
+            Provider = OnCreateDefaultProvider(Me.GetType().Name, Nothing)
+            Provider.Read(Me)
         End Sub
 
         Public Sub Write()

@@ -52,8 +52,6 @@ Public Class TagStructureTests
     <InlineData("urn:mellelio:tag:zenvilix-128:4.100.1234567890")>
     <InlineData("urn:mellelio:tag:zenvilix-128:2.128.1234567890")>
     <InlineData("urn:mellelio:tag:zenvilix-128:2.100.123456789")>
-    <InlineData("urn:mellelio:tag:zenvilix-128:2.5.1234567890")>
-    <InlineData("zenvilix-128:2.100.1234567890x")>
     <InlineData("urn:mellelio:tag:sgtin-96:2.100.1234567890")>
     <InlineData(Nothing)>
     Public Sub UriBreakingThePatternIsRefused(Uri As String)

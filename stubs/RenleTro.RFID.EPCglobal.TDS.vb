@@ -212,6 +212,10 @@ Namespace RenleTro.RFID.EPCglobal.TDS
         ''' <summary>Takes "0x" + PC + EPC words, "PPPP-EEEE...", or the same without a prefix; spaces are ignored.</summary>
         Public Shared Function TryParseHex(Text As String, ByRef Result As EPCEncoding) As Boolean
             FindEncodings(Reflection.Assembly.GetCallingAssembly())
+            Return ParseHex(Text, Result)
+        End Function
+
+        Private Shared Function ParseHex(Text As String, ByRef Result As EPCEncoding) As Boolean
             Result = Nothing
             If Text Is Nothing Then Return False
             Dim Hex As String = Regex.Replace(Text, "\s", "")
@@ -239,6 +243,10 @@ Namespace RenleTro.RFID.EPCglobal.TDS
 
         Public Shared Function TryParseRawUri(Uri As String, ByRef Result As EPCEncoding) As Boolean
             FindEncodings(Reflection.Assembly.GetCallingAssembly())
+            Return ParseRawUri(Uri, Result)
+        End Function
+
+        Private Shared Function ParseRawUri(Uri As String, ByRef Result As EPCEncoding) As Boolean
             Result = Nothing
             If String.IsNullOrEmpty(Uri) Then Return False
             For Each Parser In Parsers(UriParsers)
@@ -255,8 +263,8 @@ Namespace RenleTro.RFID.EPCglobal.TDS
         ''' <summary>A tag URI or any of the hex forms.</summary>
         Public Shared Function TryParse(Text As String, ByRef Result As EPCEncoding) As Boolean
             FindEncodings(Reflection.Assembly.GetCallingAssembly())
-            If Text IsNot Nothing AndAlso Text.Contains(":") Then Return TryParseRawUri(Text, Result)
-            Return TryParseHex(Text, Result)
+            If Text IsNot Nothing AndAlso Text.Contains(":") Then Return ParseRawUri(Text, Result)
+            Return ParseHex(Text, Result)
         End Function
     End Class
 

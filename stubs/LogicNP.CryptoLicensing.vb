@@ -1,6 +1,8 @@
 ' Stand-in for LogicNP.CryptoLicensing, the licensing library, which is not to be had. There is no
 ' licence service here, so every licence is refused: its status is never Valid, and its machine
-' code holds a NUL character, which no activation key carries.
+' code is a new random value for each licence, which no caller can know or store in advance.
+Imports System.Security.Cryptography
+
 Namespace LogicNP.CryptoLicensing
 
     Public Enum LicenseStatus
@@ -9,7 +11,14 @@ Namespace LogicNP.CryptoLicensing
     End Enum
 
     Public Class CryptoLicense
+        Private ReadOnly mMachineCode As String
+
         Public Sub New(LicenseCode As String, ValidationKey As String)
+            Dim Bytes(31) As Byte
+            Using Random As RandomNumberGenerator = RandomNumberGenerator.Create()
+                Random.GetBytes(Bytes)
+            End Using
+            mMachineCode = Convert.ToBase64String(Bytes)
         End Sub
 
         Public ReadOnly Property Status As LicenseStatus
@@ -20,7 +29,7 @@ Namespace LogicNP.CryptoLicensing
 
         Public ReadOnly Property MachineCodeAsString As String
             Get
-                Return ChrW(0) & "no licence service"
+                Return mMachineCode
             End Get
         End Property
     End Class

@@ -41,10 +41,14 @@ Public Class CoreServiceFixture
         SqlConnection.ClearAllPools()
     End Sub
 
-    Public Sub StopSqlServer()
+    Public Sub EnsureSqlServer()
+        If SqlServer.HasExited Then StartSqlServer()
+    End Sub
+
+    Public Sub StopSqlServer(Optional ClearPools As Boolean = True)
         SqlServer.Kill()
         SqlServer.WaitForExit()
-        SqlConnection.ClearAllPools()
+        If ClearPools Then SqlConnection.ClearAllPools()
     End Sub
 
     ''' <summary>

@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.Threading
 Imports CabineTrack.Zenvilix.Core
 Imports RenleTro.CabineTrack.Zenvilix.Core
@@ -129,6 +130,7 @@ Public Class CoreServiceTests
             Assert.False(Client.SetStationStatus(Token, New StationStatus With {.IsEnabled = True}).IsError)
             Dim Station = Client.GetStationByAuth(Token)
             Assert.Equal("ST1", Station.Name)
+            Assert.Equal("Portal", Station.StationType)
             Assert.False(Client.LogObservation(Token, NewObservation("act1")).IsError)
             Assert.Contains(Client.GetStationActivity(Token, "ST1").RFIDTagReadInfoList, Function(r) r.Code1 = "act1")
             Dim Antenna = Client.GetAntennaListByStation("ST1").Single(Function(a) a.AntennaID = 1)
@@ -139,6 +141,7 @@ Public Class CoreServiceTests
             Station.Description = "Renamed"
             Assert.True(Client.UpdateStationPort(Station))
             Assert.Equal("Renamed", Sql("SELECT Description FROM [StationMaster] WHERE Name='ST1'"))
+            Assert.Equal("Portal", Sql("SELECT StationType FROM [StationMaster] WHERE Name='ST1'"))
             Assert.Equal("Zenvilix-128", Client.GetTagTypeByID(1))
         Client.Close()
     End Sub
@@ -210,17 +213,21 @@ Public Class CoreServiceTests
             Dim Client = CoreServiceFixture.NewClient()
                 UI.Subscribe()
                 Assert.Equal(ErrorCode.NotAuthorized, Client.LogObservation("unknown token", NewObservation("x")).ErrCode)
-                Fixture.StopSqlServer()
-                Assert.Equal(ErrorCode.DatabaseError, Client.LogObservation(Token, NewObservation("down")).ErrCode)
-                Assert.True(Changed.WaitOne(10000))
+                Assert.True(UI.GetServiceStatuses().Single(Function(s) s.ServiceName = GlobalFunctions.DBSRV_DB).IsOpen)
+                Fixture.StopSqlServer(ClearPools:=False)
                 Dim Database = UI.GetServiceStatuses().Single(Function(s) s.ServiceName = GlobalFunctions.DBSRV_DB)
                 Assert.False(Database.IsOpen)
                 Assert.NotEqual(ServiceStatus.ServiceState.Ok, Database.state)
+                Assert.True(Changed.WaitOne(10000))
+                SqlConnection.ClearAllPools()
+                Assert.Equal(ErrorCode.DatabaseError, Client.LogObservation(Token, NewObservation("down")).ErrCode)
+                Fixture.StartSqlServer()
+                Assert.True(UI.GetServiceStatuses().Single(Function(s) s.ServiceName = GlobalFunctions.DBSRV_DB).IsOpen)
             UI.Close()
             Client.Close()
         Finally
             RemoveHandler CoreUICallbackHandler.ServiceStateStateChanged, Handler
-            Fixture.StartSqlServer()
+            Fixture.EnsureSqlServer()
         End Try
     End Sub
 
@@ -257,10 +264,13 @@ Public Class CoreServiceTests
                 Assert.Contains("Removed:ST4:False", Events)
 
                 Events.Clear()
+                ' The address that a log-on stores, then the station's first call after it.
+                Sql("UPDATE [StationMaster] SET IPAddress='127.0.0.1' WHERE Name='ST3'")
                 Dim Station = CoreServiceFixture.NewClient()
                 Station.SetStationStatus("token-ST3", New StationStatus With {.IsEnabled = True})
                 Station.Close()
                 Assert.Equal({"StatusChanged:ST3:True", "ConnectionStatusChanged:ST3:True"}, Events)
+                Assert.Equal("127.0.0.1", Manager.GetStationList().Single(Function(s) s.UniqueID = "ST3").IPAddress)
 
                 Events.Clear()
                 Manager.GetStationList().Single(Function(s) s.UniqueID = "ST3").LastTxTime = Date.Now.AddMinutes(-5)

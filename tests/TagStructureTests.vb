@@ -38,9 +38,12 @@ Public Class TagStructureTests
     <Fact>
     Public Sub TagUriParses()
         Dim Tag As Zenvilix128 = Nothing
-        Assert.True(Zenvilix128.TryParseTagEncodingURI("urn:mellelio:tag:zenvilix-128:2.100.1234567890", Tag))
+        Assert.True(Zenvilix128.TryParseTagEncodingURI("urn:mellelio:tag:zenvilix-128:2.100.1073741823", Tag))
         Assert.Equal(Zenvilix128.FilterValues.Pallet, Tag.FilterValue)
         Assert.Equal(100S, Tag.IdType)
+        Assert.Equal(Zenvilix128.MaxUnitId, Tag.UnitId)
+        Assert.Equal("urn:mellelio:tag:zenvilix-128:2.100.1073741823", Tag.GetTagUriString())
+        Assert.True(Tag.IsValid())
         Assert.True(Zenvilix128.TryParseTagEncodingURI("ZENVILIX-128:1.005.0000000001", Tag))
         Assert.Equal(Zenvilix128.FilterValues.Grouping, Tag.FilterValue)
         Assert.Equal(5S, Tag.IdType)
@@ -52,9 +55,10 @@ Public Class TagStructureTests
     <InlineData("urn:mellelio:tag:zenvilix-128:4.100.1234567890")>
     <InlineData("urn:mellelio:tag:zenvilix-128:2.128.1234567890")>
     <InlineData("urn:mellelio:tag:zenvilix-128:2.100.123456789")>
+    <InlineData("urn:mellelio:tag:zenvilix-128:2.100.1234567890")>
     <InlineData("urn:mellelio:tag:sgtin-96:2.100.1234567890")>
     <InlineData(Nothing)>
-    Public Sub UriBreakingThePatternIsRefused(Uri As String)
+    Public Sub UriBreakingThePatternOrTheUnitIdRangeIsRefused(Uri As String)
         Dim Tag As Zenvilix128 = Nothing
         Assert.False(Zenvilix128.TryParseTagEncodingURI(Uri, Tag))
         Assert.Null(Tag)

@@ -9,13 +9,11 @@ Imports RenleTro.Logger
 Public Class StationInfo
     <DataMember(Order:=0)> Public StnMaster As StationMaster
     <DataMember(Order:=1)> Public StnStatus As StationStatus
-    <DataMember(Order:=2)> Public IPAddress As String
     <DataMember(Order:=3)> Public LastTxTime As DateTime
 
     Public Sub New(StnMaster As StationMaster)
         Me.StnMaster = StnMaster
         Me.StnStatus = New StationStatus
-        Me.IPAddress = StnMaster.IPAddress
         Me.LastTxTime = DateTime.Now
     End Sub
 
@@ -23,6 +21,13 @@ Public Class StationInfo
     Public ReadOnly Property UniqueID As String
         Get
             Return StnMaster.Name
+        End Get
+    End Property
+
+    ''' <summary>The address the station last logged on from, as its current master record holds it.</summary>
+    Public ReadOnly Property IPAddress As String
+        Get
+            Return StnMaster.IPAddress
         End Get
     End Property
 

@@ -1450,6 +1450,7 @@ Public Class CabineTrackCoreService
 							.AuthTimestamp = SqlConnectionManager.GetDateValue(rdr("AuthTimestamp"), Date.MinValue)
 							.TagMgrTimeOut = SqlConnectionManager.GetIntegerValue(rdr("TagMgrTimeOut"), 0)
 							.TagMgrDupTime = SqlConnectionManager.GetIntegerValue(rdr("TagMgrDupTime"), 0)
+							.StationType = SqlConnectionManager.GetStringValue(rdr("StationType"), Nothing, False)
 						End With
 					Else
 						StnMaster = New StationMaster(ErrorCode.NotAuthorized, "Station Not Logged On")

@@ -41,20 +41,23 @@ Partial Module GlobalFunctions
         End Get
     End Property
 
-    ''' <summary>The service's database with a short timeout, for status checks.</summary>
+    ''' <summary>
+    ''' The service's database with a short timeout, for status checks. It takes no pooled
+    ''' connection, as a pooled one can be handed back without reaching the server.
+    ''' </summary>
     ReadOnly Property FastDBAccessVerify As String
         Get
             With App.Configuration
-                Return ConnectionString(.SQLCabineTrackDataSource, .SQLCabineTrackInitialCatalog, .SQLCabineTrackIntegratedSecurity, .SQLCabineTrackUser, .SQLCabineTrackPassword, 2)
+                Return ConnectionString(.SQLCabineTrackDataSource, .SQLCabineTrackInitialCatalog, .SQLCabineTrackIntegratedSecurity, .SQLCabineTrackUser, .SQLCabineTrackPassword, 2) & ";Pooling=False"
             End With
         End Get
     End Property
 
-    ''' <summary>The customer (registration) database with a short timeout, for status checks.</summary>
+    ''' <summary>The customer (registration) database, checked as FastDBAccessVerify checks the service's.</summary>
     ReadOnly Property FastHostAccessVerify As String
         Get
             With App.Configuration
-                Return ConnectionString(.SQLCustomerDataSource, .SQLCustomerInitialCatalog, .SQLCustomerIntegratedSecurity, .SQLCustomerUser, .SQLCustomerPassword, 2)
+                Return ConnectionString(.SQLCustomerDataSource, .SQLCustomerInitialCatalog, .SQLCustomerIntegratedSecurity, .SQLCustomerUser, .SQLCustomerPassword, 2) & ";Pooling=False"
             End With
         End Get
     End Property

@@ -365,7 +365,7 @@ Public Class StationManager
 
         SyncLock mStnInfoList
             Do While mStnInfoList.Count > 0
-                ' Deleted is raised while the station is still in the list. Handlers that look it
+                ' Removed is raised while the station is still in the list. Handlers that look it
                 ' up still find it.
                 RaiseEvent StationChanged(StationEventType.Removed, mStnInfoList(0))
                 mStnInfoList.RemoveAt(0)
@@ -441,7 +441,7 @@ Public Class StationManager
                     RaiseEvent StationChanged(StationEventType.StatusChanged, StationObj)
                 End If
                 ' This is independent of the check above, so one update can raise both
-                ' StatusUpdate and LogonUpdate.
+                ' StatusChanged and ConnectionStatusChanged.
                 If StnStatusEvent.IsOnLineChanged Then
                     'Fire the LogonChange event...
                     RaiseEvent StationChanged(StationEventType.ConnectionStatusChanged, StationObj)
@@ -481,8 +481,8 @@ Public Class StationManager
                         newStatus.IsOnLine = False
 
                         ' Clearing IsOnLine makes IsOnLineChanged true, so the station is logged
-                        ' OFF and LogonUpdate is raised. The station then stays out of later idle
-                        ' checks until it is online again.
+                        ' OFF and ConnectionStatusChanged is raised. The station then stays out of
+                        ' later idle checks until it is online again.
                         OnStationStatusUpdate(StnInfo, newStatus)
 
                     End If

@@ -504,7 +504,7 @@ Partial Public Class Zenvilix128
     ''' <item>Check Syntax Conformance (defined by the <see cref="UriRegexPatternTag"/>
     ''' constant).</item>
     ''' <item>Extract the key-parts to work further with: {"Filter Value",
-    ''' "ID Type"}</item>
+    ''' "ID Type", "Unit ID"}</item>
     ''' </list>
     ''' </summary>
     ''' <param name="Uri">Full or pure Tag Encoding URI, such as
@@ -529,7 +529,7 @@ Partial Public Class Zenvilix128
             Dim ItemRef As UInt32 = CUShort(GeneralData(1))
 
             Try
-                Return New Zenvilix128(FilterValue, ItemRef)
+                Return New Zenvilix128(FilterValue, ItemRef) With {.UnitId = CInt(GeneralData(2))}
             Catch ex As Exception
                 Throw ex
             End Try

@@ -75,6 +75,19 @@ Public Class ConsoleTests
     End Sub
 
     <Fact>
+    Public Sub EditedAntennaShowsAndKeepsItsOwnState()
+        Dim Stamp As New Date(2025, 3, 1, 10, 30, 0)
+        Dim Antenna As New AntennaMaster With {.StationName = "ST1", .PortalName = "P", .AntennaID = 4, .RFIDAntenna = 4, .TxPower = 20, .RxSensitivity = -60, .Enabled = -1, .TimeStamp = Stamp}
+        Using Form As New FrmEditAntenna(Antenna, New List(Of AntennaMaster) From {Antenna}, "ST1", New List(Of StationMaster))
+            Form.Show()
+            Assert.Equal("Edit Antenna", Form.Text)
+            Assert.Equal(Stamp, Form.dateLastUpdate.EditValue)
+            Form.btnOK.PerformClick()
+            Assert.Equal(-1, Form.AntMaster.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StationListFollowsAndSavesTheViewOrder()
         CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey) VALUES('VA', 'KVA')")
         CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey) VALUES('VB', 'KVB')")
@@ -116,11 +129,14 @@ Public Class ConsoleTests
     Public Sub MainWindowFollowsTheServiceItsStationsAndSavesItsState()
         Dim LockFile As String = Path.Combine(Path.GetTempPath(), UI.App.Configuration.ServiceNameHost & ".lock")
         File.WriteAllText(LockFile, Process.GetCurrentProcess().Id.ToString())
+        UI.App.Configuration.MinimizeToSysTray = False
         Dim Form As New frmMain
         Try
             Form.Show()
-            Assert.True(Pump(Function() Form.tsslCoreServiceStatus.Text.EndsWith("Online") AndAlso Form.tsslGalaxyTrackDBStatus.Text.EndsWith("Online")))
+            Assert.False(Form.chkMinimizeToSysTray.Checked)
+            Assert.True(Pump(Function() Form.tsslCoreServiceStatus.Text.EndsWith("Online") AndAlso Form.tsslGalaxyTrackDBStatus.Text.EndsWith("Online") AndAlso Form.tsslCustomerDBStatus.Text.EndsWith("Online")))
             Assert.Equal(CoreUIMsgs.CoreUI_005_CabineTrack_Zenvilix_DB & " - Online", Form.tsslGalaxyTrackDBStatus.Text)
+            Assert.Equal(CoreUIMsgs.CoreUI_008_CustomerDB & " - Online", Form.tsslCustomerDBStatus.Text)
 
             Dim Callback As New CoreUICallbackHandler
             Dim Station As New StationInfo(New StationMaster With {.Name = "GRID1", .Description = "grid", .IPAddress = "10.1.1.1"})
@@ -141,6 +157,7 @@ Public Class ConsoleTests
             Assert.True(Pump(Function() Form.tsslCoreServiceStatus.Text.EndsWith("Offline")))
 
             Form.chkKeepWindowOnTop.Checked = True
+            Form.chkMinimizeToSysTray.Checked = True
             Form.Close()
         Finally
             File.Delete(LockFile)
@@ -149,6 +166,7 @@ Public Class ConsoleTests
         Dim Saved As New UI.AppConfig
         Saved.Initialize()
         Assert.True(Saved.KeepWindowOnTop)
+        Assert.True(Saved.MinimizeToSysTray)
         Assert.Equal(UI.App.Configuration.Bounds, Saved.Bounds)
     End Sub
 

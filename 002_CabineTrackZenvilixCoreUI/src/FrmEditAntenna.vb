@@ -28,7 +28,7 @@ Public Class FrmEditAntenna
         End Set
     End Property
 
-''' <summary>
+    ''' <summary>
     ''' AntMaster is the antenna to edit, or Nothing to add one to StationName; AntennaList holds the
     ''' station's antennas, against which a new ID is checked.
     ''' </summary>
@@ -39,6 +39,11 @@ Public Class FrmEditAntenna
         mStationList = StationList
         mCurrentAction = If(AntMaster Is Nothing, "Add", "Edit")
         txtStation.Text = StationName
+        ' An edited antenna shows its own state and time; a new one keeps the designer's defaults.
+        If AntMaster IsNot Nothing Then
+            chbEnabled.Checked = AntMaster.Enabled <> 0
+            dateLastUpdate.EditValue = AntMaster.TimeStamp
+        End If
     End Sub
 
 #Region " DIALOG EVENT HANDLERS "

@@ -358,6 +358,7 @@ Public Class frmMain
                             SetDBStatus(Me.tsslGalaxyTrackDBStatus, CoreUIMsgs.CoreUI_005_CabineTrack_Zenvilix_DB, ServcStatus.state)
 
                         Case CoreUIMsgs.CoreUI_008_CustomerDB
+                            SetDBStatus(Me.tsslCustomerDBStatus, CoreUIMsgs.CoreUI_008_CustomerDB, ServcStatus.state)
 
                         ' Select Case accepts this non-constant value. Cases are tested in order,
                         ' so if it equals an earlier name, that earlier branch wins.

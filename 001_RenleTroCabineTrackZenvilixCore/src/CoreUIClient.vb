@@ -11,10 +11,13 @@ Public Class CoreUIClient
 
     ''' <summary>
     ''' Mono's net.tcp duplex channel never completes the close handshake and Close waits out a
-    ''' full minute before it throws, so the session is ended by aborting the channel.
+    ''' full minute before it throws, so the session is ended by aborting the channel. Mono's
+    ''' listener drops a connection that it accepts while it is still closing the aborted one's
+    ''' server side, so the next call waits until that is done.
     ''' </summary>
     Public Shadows Sub Close()
         Abort()
+        System.Threading.Thread.Sleep(150)
     End Sub
 
     ''' <summary>

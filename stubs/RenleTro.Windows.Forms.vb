@@ -135,12 +135,9 @@ Namespace RenleTro.Windows.Forms.Ex
 
         Public Property Enabled As Boolean
 
-        ''' <summary>
-        ''' Starts disabled: the form enables it from its own setting. The second argument, an option
-        ''' of the library's that this stand-in does without, does not switch it on.
-        ''' </summary>
-        Public Sub New(Form As Form, UnusedOption As Boolean)
+        Public Sub New(Form As Form, Enabled As Boolean)
             Me.Form = Form
+            Me.Enabled = Enabled
             Icon.Text = Form.Text
             AddHandler Form.Resize, AddressOf OnResize
             AddHandler Icon.MouseClick, AddressOf Restore

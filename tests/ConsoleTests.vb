@@ -25,6 +25,22 @@ Public Class ConsoleTests
         Return False
     End Function
 
+    ''' <summary>Closes the next form that opens, such as a message box, and answers its caption.</summary>
+    Private Shared Function CloseNextDialog() As Func(Of String)
+        Dim Open = Application.OpenForms.Cast(Of Form).ToList()
+        Dim Caption As String = Nothing
+        Dim Ticker As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler Ticker.Tick, Sub()
+                                    Dim Dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) Not Open.Contains(f))
+                                    If Dialog Is Nothing Then Return
+                                    Ticker.Dispose()
+                                    Caption = Dialog.Text
+                                    Dialog.Close()
+                                End Sub
+        Ticker.Start()
+        Return Function() Caption
+    End Function
+
     Private Shared Function Key(Text As String) As String
         Return Convert.ToBase64String(Encoding.UTF8.GetBytes(Text))
     End Function
@@ -53,8 +69,19 @@ Public Class ConsoleTests
     End Sub
 
     <Fact>
+    Public Sub EditedStationKeepsItsDuplicateTime()
+        Dim Station As New StationMaster With {.Name = "Dock_2", .Description = "Dock", .IPAddress = "10.0.0.7", .ActivationKey = Key("Portal|0042"), .LicenseKey = "LIC", .StationType = "Portal", .TagMgrDupTime = 60}
+        Using Form As New frmEditStation(Station, New List(Of StationMaster) From {Station})
+            Form.Show()
+            Form.btnOK.PerformClick()
+            Assert.Equal(60, Form.StnConfig.TagMgrDupTime)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AntennaFieldRulesAndNewAntennaPorts()
-        Using Form As New FrmEditAntenna(Nothing, New List(Of AntennaMaster), "ST1", New List(Of StationMaster))
+        Dim Taken As New AntennaMaster With {.StationName = "TestST", .AntennaID = 5}
+        Using Form As New FrmEditAntenna(Nothing, New List(Of AntennaMaster) From {Taken}, "TestST", New List(Of StationMaster))
             Form.Show()
             Assert.Equal("Add Antenna", Form.Text)
             Form.txtAntennaID.Text = "129"
@@ -68,9 +95,15 @@ Public Class ConsoleTests
             Assert.False(Form.btnOK.Enabled)
             Form.txtSensitivity.Text = "-65"
             Form.txtPortal.Text = "Dock 1"
+            Form.txtAntennaID.Text = "5"
+            Dim Shown = CloseNextDialog()
+            Form.btnOK.PerformClick()
+            Assert.Equal("Antenna ID already exists", Shown())
+            Assert.Null(Form.AntMaster)
+            Form.txtAntennaID.Text = "2"
             Form.btnOK.PerformClick()
             Assert.Equal(17, Form.AntMaster.RFIDAntenna)
-            Assert.Equal("ST1", Form.AntMaster.StationName)
+            Assert.Equal("TestST", Form.AntMaster.StationName)
         End Using
     End Sub
 
@@ -109,6 +142,7 @@ Public Class ConsoleTests
         For Each Id In {1, 2, 3}
             CoreServiceFixture.Sql("INSERT INTO [AntennaMaster](StationName, PortalName, AntennaID, RFIDAntenna, Enabled) VALUES('AN1', 'P', @p0, @p0, -1)", Id)
         Next
+        CoreServiceFixture.Sql("INSERT INTO [StationMaster](Name, ActivationKey) VALUES('AN2', 'KAN2')")
         UI.App.Configuration.AntennaViewOrder = "3,1"
         Using Form As New frmEditAntennae
             Form.Show()
@@ -120,6 +154,9 @@ Public Class ConsoleTests
             Form.lvwAntennae.Items(0).Selected = True
             Form.btnMoveDown.PerformClick()
             Assert.Equal({"1", "3", "2"}, Ids())
+            Form.cbStationList.SelectedItem = "AN2"
+            Assert.Equal("1,3,2", UI.App.Configuration.AntennaViewOrder)
+            Assert.Empty(Ids())
             Form.Close()
         End Using
         Assert.Equal("1,3,2", UI.App.Configuration.AntennaViewOrder)

@@ -20,7 +20,7 @@ Public Class DBManager
             Return ret
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, $"Cannot GetStationList", ex)
-            client.Abort()
+            client?.Abort()
         End Try
 
         Return Nothing
@@ -37,7 +37,7 @@ Public Class DBManager
             ret = client.UpdateStation(StnInfo)
             client.Close()
         Catch ex As Exception
-            client.Abort()
+            client?.Abort()
             AppLogger.LogMsg(LogLevel.Error, $"UpdateStation", ex)
         End Try
 
@@ -56,7 +56,7 @@ Public Class DBManager
             client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, $"InsertStation", ex)
-            client.Abort()
+            client?.Abort()
         End Try
         Return ret
 
@@ -73,7 +73,7 @@ Public Class DBManager
             client.Close()
         Catch ex As Exception
             AppLogger.LogMsg(LogLevel.Error, $"DeleteStation", ex)
-            client.Abort()
+            client?.Abort()
         End Try
         Return ret
     End Function

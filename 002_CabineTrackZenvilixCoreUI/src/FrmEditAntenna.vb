@@ -136,7 +136,6 @@ Public Class FrmEditAntenna
                 End If
 
                 ' antenna ID already exists
-                If antenna.StationName.ToLower.Contains("test") Then Continue For
                 Dim sMsg As String =
                     $"An Antenna ID  with the specified value /'{sLastupdated}'  already exists in database. Please enter a unique Antenna Id"
 

@@ -248,7 +248,8 @@ Public Class frmEditAntennae
 
   Private Sub cbStationList_EditValueChanged(sender As Object, e As EventArgs) Handles cbStationList.EditValueChanged
 
-    PopulateList()
+    ' Saves the listed station's order, then lists the newly selected station.
+    SaveViewOrder()
 
   End Sub
 
@@ -368,6 +369,7 @@ Public Class frmEditAntennae
           selectedItem.SubItems(1).Text = theAntenna.AntennaID
           selectedItem.SubItems(2).Text = If(theAntenna.Enabled = -1, "Yes", "No")
           selectedItem.SubItems(3).Text = theAntenna.TimeStamp.ToString
+          selectedItem.Tag = theAntenna
 
           _antMasterChanged = True
           SetButtonVisibility()
@@ -578,7 +580,8 @@ Public Class frmEditAntennae
   End Function
 
   ''' <summary>
-  ''' Runs on every close. Only the currently listed station's IDs are written, comma-joined in
+  ''' Runs on every close and before another station is listed. Only the currently listed
+  ''' station's IDs are written, comma-joined in
   ''' display order, e.g. rows A3 then A1 give "A3,A1". The flag is set only when the text differs
   ''' from the stored setting.
   ''' </summary>
@@ -600,7 +603,8 @@ Public Class frmEditAntennae
 
     Dim listView = String.Join(",", tempView.ToArray)
 
-    If listView <> App.Configuration.AntennaViewOrder Then
+    ' An empty list, with no station selected yet, keeps the saved order.
+    If tempView.Count > 0 AndAlso listView <> App.Configuration.AntennaViewOrder Then
 
       App.Configuration.AntennaViewOrder = listView
 

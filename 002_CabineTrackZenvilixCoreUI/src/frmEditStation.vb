@@ -204,6 +204,9 @@ Public Class frmEditStation
         mvValidator.AddIPAddress(txtIPAddress, vSoftware.IPAddress)
         mvValidator.AddCustom(rtxActivationKey, vSoftware.ActivationKey, AddressOf ValidateActivationKey, True)
         mvValidator.AddCustomRegEx(rtxLicenseKey, vSoftware.LicenseKey, VALID_LICENSEKEY_REGEX, True)
+        ' An edited station shows its stored duplicate time; a new one, or one stored outside
+        ' nudDuplicate's 4..86400, keeps the designer value of 300.
+        If vSoftware.TagMgrDupTime >= nudDuplicate.Minimum AndAlso vSoftware.TagMgrDupTime <= nudDuplicate.Maximum Then nudDuplicate.Value = vSoftware.TagMgrDupTime
 
     End Sub
 
@@ -328,8 +331,6 @@ Public Class frmEditStation
 
         mvStation.ActivationKey = rtxActivationKey.Text
         mvStation.LicenseKey = rtxLicenseKey.Text
-        ' nudDuplicate is limited to 4..86400 and is not loaded from the station, so it starts at
-        ' its designer value of 300.
         mvStation.TagMgrDupTime = CInt(nudDuplicate.Value)
 
     End Sub

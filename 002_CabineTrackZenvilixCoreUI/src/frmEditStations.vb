@@ -258,13 +258,13 @@ Public Class frmEditStations
 
             If (oFrm.ShowDialog = Windows.Forms.DialogResult.OK) Then
                 stnConfig = oFrm.StnConfig
-                ' The row is updated only after the database accepts the change. The Tag keeps the
-                ' object it was created with.
+                ' The row and its Tag are updated only after the database accepts the change.
                 If (DBManager.UpdateStation(stnConfig)) Then
                     stnItem.SubItems(0).Text = stnConfig.Name
                     stnItem.SubItems(1).Text = stnConfig.Description
                     stnItem.SubItems(2).Text = stnConfig.IPAddress
                     stnItem.SubItems(3).Text = stnConfig.StationType
+                    stnItem.Tag = stnConfig
                     m_bStnConfigChanged = True
                     ValidateUI()
                     bResult = True

@@ -72,7 +72,7 @@ Public Class frmMain
         ' Clear the in-designer items from the station grid.
         Me.dgvStationStatus.Rows.Clear()
         'Windows service monitoring facility -- minimize to sys tray mgr.
-        mMinToSysTrayMgr = New MinToSysTrayMgr(Me, True)
+        mMinToSysTrayMgr = New MinToSysTrayMgr(Me, m_MinimizeToSysTray)
 
 
         RestoreWindowState()
@@ -333,7 +333,8 @@ Public Class frmMain
 
                 End Select
             End If
-        Catch
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.Err, "lcStationEvent {0}: {1}", Event_Renamed, ex)
         End Try
     End Sub
 

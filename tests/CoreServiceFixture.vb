@@ -137,6 +137,16 @@ End Class
 Friend Class SystemManagerAccess
     Inherits SystemManager
 
+    ''' <summary>Shuts down as the manager thread does when InitManager failed before the station manager existed.</summary>
+    Public Sub ShutdownWithoutStationManager()
+        Dim Kept As StationManager = SwapStationManager(Nothing)
+        Try
+            ShutdownManager()
+        Finally
+            SwapStationManager(Kept)
+        End Try
+    End Sub
+
     ''' <summary>Puts Manager in place of the service's station manager and answers the one it replaced.</summary>
     Public Shared Function SwapStationManager(Manager As StationManager) As StationManager
         Dim Replaced As StationManager = mStnMgr

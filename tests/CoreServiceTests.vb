@@ -23,15 +23,31 @@ Public Class CoreServiceTests
 
     <Fact>
     Public Sub VersionAndRefusedAuthentication()
+        Dim LoggedOn As Boolean? = Nothing
+        Dim Handler As CabineTrackCoreService.ClientConnectionChangeDelegate = Sub(Station, IsLoggedOn) LoggedOn = IsLoggedOn
+        AddHandler CabineTrackCoreService.ClientConnectionChanged, Handler
         Dim Client = CoreServiceFixture.NewClient()
+        Try
             Assert.False(String.IsNullOrEmpty(Client.GetVersion()))
             Assert.Equal(ErrorCode.NotAuthorized, Client.AuthenticateStation("no such key").ErrCode)
             ' ST1 has a licence key, which the licensing library refuses.
             Dim Reply = Client.AuthenticateStation("KEY-1")
             Assert.Equal(ErrorCode.InvalidActivationKey, Reply.ErrCode)
             Assert.Null(Reply.AuthToken)
+            Assert.False(LoggedOn)
             Assert.Equal(Token, Sql("SELECT AuthToken FROM [StationMaster] WHERE Name='ST1'"))
-        Client.Close()
+        Finally
+            RemoveHandler CabineTrackCoreService.ClientConnectionChanged, Handler
+            Client.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StartFailsWhenAHostCannotOpenAndStopsNeedNoHostsOrStationManager()
+        ' The fixture's service holds the ports.
+        Assert.ThrowsAny(Of Exception)(Sub() Call New ServiceUnderTest().Start())
+        Call New ServiceUnderTest().Halt()
+        Call New SystemManagerAccess().ShutdownWithoutStationManager()
     End Sub
 
     <Fact>
@@ -77,16 +93,21 @@ Public Class CoreServiceTests
         ' The control sends its serial Base64-encoded, which is how the activation key is stored.
         Sql("INSERT INTO [StationMaster](Name, ActivationKey, LicenseKey) VALUES('ST5', @p0, 'LIC-5')", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("serial-5")))
         Dim Reply As CoreAuthResponse = Nothing
+        Dim Answers As Integer = 0
         Dim Answered As New ManualResetEvent(False)
         Dim Control As New CoreClientControl("NetTcpBinding_ICoreService", "serial-5")
         AddHandler Control.AuthenticationChanged, Sub(Sender, Response)
                                                       Reply = Response
+                                                      Interlocked.Increment(Answers)
                                                       Answered.Set()
                                                   End Sub
         Control.Start()
         Try
             Assert.True(Answered.WaitOne(15000))
             Assert.Equal(ErrorCode.InvalidActivationKey, Reply.ErrCode)
+            ' A refused activation key waits before the next try.
+            Thread.Sleep(1000)
+            Assert.Equal(1, Answers)
             Assert.False(Control.IsConnected)
             Assert.False(Control.LogObservation(NewObservation("refused"), Nothing))
         Finally

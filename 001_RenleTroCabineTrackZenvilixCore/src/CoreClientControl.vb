@@ -399,6 +399,8 @@ Public Class CoreClientControl
                         reply = client.TableMaster_Insert(m_AuthToken, TblMstr)
                     End If
                 End If
+
+                client.Close()
             Else
                 reply = New CoreResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -427,6 +429,8 @@ Public Class CoreClientControl
                         reply = client.TableMaster_Update(m_AuthToken, TblMstr)
                     End If
                 End If
+
+                client.Close()
             Else
                 reply = New CoreResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -455,6 +459,8 @@ Public Class CoreClientControl
                         reply = client.TableMaster_GetByRecordId(m_AuthToken, RecordId)
                     End If
                 End If
+
+                client.Close()
             Else
                 reply = New CoreTableMasterResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -486,6 +492,8 @@ Public Class CoreClientControl
                         reply = client.TableMaster_GetByTableName(m_AuthToken, TableName)
                     End If
                 End If
+
+                client.Close()
             Else
                 reply = New CoreTableMasterResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -515,6 +523,8 @@ Public Class CoreClientControl
                         reply = client.TableMaster_GetAll(m_AuthToken)
                     End If
                 End If
+
+                client.Close()
             Else
                 reply = New CoreTableMasterResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -547,6 +557,8 @@ Public Class CoreClientControl
                         Reply = client.GetStationActivity(m_AuthToken, Station)
                     End If
                 End If
+
+                client.Close()
             Else
                 Reply = New RFIDTagReadInfoResponse(ErrorCode.NotAuthorized, "Station Not Authorized")
             End If
@@ -655,7 +667,9 @@ Public Class CoreClientControl
 
                             AppLogger.LogMsg(LogLevel.Details, "Reconnect wait period of: {0} has elapsed-- stopping reconnect timer and attempting to connect to server", Reconnect_DelayMS.ToString)
                             ConnectionStopWatch.Reset()
-                            If (Not IsReAuth()) Then
+                            ' A refusing reply is analysed below; only a call that got no reply
+                            ' (IsReAuth disconnected, dropping m_Client) fails here.
+                            If (Not IsReAuth()) AndAlso m_Client Is Nothing Then
                                 AppLogger.LogMsg(LogLevel.Details, "Could not establish Authentication with endpoint : error=`{0}`", m_AuthResponse.ErrMsg)
                                 ' A failed attempt restarts the timer, so the next try waits
                                 ' the current Reconnect_DelayMS again. That delay is not

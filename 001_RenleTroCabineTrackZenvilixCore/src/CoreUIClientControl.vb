@@ -86,7 +86,7 @@ Public Class CoreUIClientControl
                 Return mCore.GetAllStations
             End If
         Catch ex As Exception
-
+            AppLogger.LogMsg(LogLevel.Error, "GetAllStations: {0}", New Object() {ex})
         End Try
         ' Disconnection and call errors both give an empty list, so callers cannot tell them
         ' apart.
@@ -99,7 +99,7 @@ Public Class CoreUIClientControl
                 mCore.UpdateStationList()
             End If
         Catch ex As Exception
-
+            AppLogger.LogMsg(LogLevel.Error, "UpdateStationList: {0}", New Object() {ex})
         End Try
     End Sub
 

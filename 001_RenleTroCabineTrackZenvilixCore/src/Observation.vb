@@ -232,6 +232,6 @@ Partial Public Class Observation
 	End Sub
 
 	Public Overrides Function ToString() As String
-		Return String.Format("Time={0};TagTID={1}:{6}, StnName={2}, ObsType={5}, ErrorCode={7}, Code1={8}", ObservationTime, TagAsString, SerializedTID, StationName, Antenna.ToString(), ObsType.ToString(), UserId, ErrorCode.ToString(), Code1, mEPCData)
+		Return String.Format("Time={0};TagTID={1}:{2}, StnName={3}, ObsType={5}, ErrorCode={7}, Code1={8}", ObservationTime, TagAsString, SerializedTID, StationName, Antenna.ToString(), ObsType.ToString(), UserId, ErrorCode.ToString(), Code1, mEPCData)
 	End Function
 End Class

@@ -165,8 +165,8 @@ Public Class CabineTrackCoreService
 						CoreResp.SetError(ErrorCode.InvalidActivationKey, "Please Activate Station")
 					End If
 				End If
-				AppLogger.LogMsg(LogLevel.Debug, "Raising Connection Change Event for {0}, IsError {1}.", StnMaster.Name, StnMaster.IsError.ToString)
-				RaiseEvent ClientConnectionChanged(StnMaster, Not StnMaster.IsError)
+				AppLogger.LogMsg(LogLevel.Debug, "Raising Connection Change Event for {0}, IsError {1}.", StnMaster.Name, CoreResp.IsError.ToString)
+				RaiseEvent ClientConnectionChanged(StnMaster, Not CoreResp.IsError)
 			Else
 				CoreResp.SetError(ErrorCode.DatabaseError, "Cannot Connect to Core DB")
 			End If
@@ -952,8 +952,8 @@ Public Class CabineTrackCoreService
 							.TimeStamp = SqlConnectionManager.GetDateValue(rdr("TimeStamp"), #1/1/1900#)
 						End With
 						plstTableMaster.Add(TableMst)
-						fSuccess = True
 					End While
+					fSuccess = True
 				End Using
 			End Using
 		Catch ex As Exception
@@ -984,8 +984,8 @@ Public Class CabineTrackCoreService
 							.TimeStamp = SqlConnectionManager.GetDateValue(rdr("TimeStamp"), #1/1/1900#)
 						End With
 						plstTableMaster.Add(TableMst)
-						fSuccess = True
 					End While
+					fSuccess = True
 				End Using
 			End Using
 		Catch ex As Exception
@@ -1014,8 +1014,8 @@ Public Class CabineTrackCoreService
 							.TimeStamp = SqlConnectionManager.GetDateValue(rdr("TimeStamp"), #1/1/1900#)
 						End With
 						plstTableMaster.Add(TableMst)
-						fSuccess = True
 					End While
+					fSuccess = True
 				End Using
 			End Using
 		Catch ex As Exception
@@ -1207,8 +1207,8 @@ Public Class CabineTrackCoreService
 							.PalletId = CULng(SqlConnectionManager.GetStringValue(rdr("PalletId"), "0", True))
 						End With
 						plstTagReadInfo.Add(TagRead)
-						fSuccess = True
 					End While
+					fSuccess = True
 				End Using
 			End Using
 		Catch ex As Exception
@@ -1405,7 +1405,7 @@ Public Class CabineTrackCoreService
 							.StationType = SqlConnectionManager.GetStringValue(rdr("StationType"), Nothing, False)
 						End With
 					Else
-						StnMaster.SetError(ErrorCode.NotAuthorized, "Station Not Found")
+						StnMaster.SetError(ErrorCode.NotFound, "Station Not Found")
 					End If
 				End Using
 			End Using

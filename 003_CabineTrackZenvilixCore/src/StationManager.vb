@@ -91,7 +91,9 @@ Public Class StationManager
     ''' </summary>
     Public Function GetStationList() As List(Of StationInfo)
         Dim l As New List(Of StationInfo)
-        l.AddRange(mStnInfoList)
+        SyncLock mStnInfoList
+            l.AddRange(mStnInfoList)
+        End SyncLock
         Return l
     End Function
 
@@ -211,6 +213,9 @@ Public Class StationManager
         RemoveHandler CabineTrackCoreService.ClientTransactionReceived, AddressOf OnClientTransactionReceived
         RemoveHandler CabineTrackCoreService.ClientConnectionChanged, AddressOf OnClientConnectionChanged
 
+        'Stop the idle check timer
+        mCheckForIdleStationsTimer?.Dispose()
+
         'Close all Stations
         CloseAllStations()
         RemoveAllStations()
@@ -284,7 +289,9 @@ Public Class StationManager
                         If NewStnMaster.Name = OldStnInfo.StnMaster.Name Then
                             'If Station already existed in OLD LIST, check if data just has changed.
                             'Otherwise if not, add to DELETE LIST
-                            If NewStnMaster IsNot OldStnInfo.StnMaster Then
+                            If NewStnMaster.IPAddress <> OldStnInfo.StnMaster.IPAddress OrElse NewStnMaster.Description <> OldStnInfo.StnMaster.Description OrElse
+                               NewStnMaster.AuthToken <> OldStnInfo.StnMaster.AuthToken OrElse NewStnMaster.AuthTimestamp <> OldStnInfo.StnMaster.AuthTimestamp OrElse
+                               NewStnMaster.LicenseKey <> OldStnInfo.StnMaster.LicenseKey Then
                                 'Station data has changed, notify and update changes...
                                 OldStnInfo.StnMaster.IPAddress = NewStnMaster.IPAddress
                                 OldStnInfo.StnMaster.Description = NewStnMaster.Description
@@ -295,7 +302,6 @@ Public Class StationManager
                             Else
                                 'Station Data has not changed...
                             End If
-                            RaiseEvent StationChanged(StationEventType.Modified, OldStnInfo)
                             StationFound = True
                             Exit For
                         End If

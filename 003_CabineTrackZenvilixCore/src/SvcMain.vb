@@ -49,7 +49,7 @@ Public Class SvcMain
             AppLogger.Clear()
             AppLogger.Add(New WindowsEventLogLogger(LogLevel.Info, "CabinetTrack.MelronorCore", "CabinetTrack"))
 
-            AppLogger.LogMsgUncond(LogLevel.Info, "CabinetTrack Core Service Version {0}", My.Application.Info.Title, My.Application.Info.Version.ToString)
+            AppLogger.LogMsgUncond(LogLevel.Info, "CabinetTrack Core Service Version {1}", My.Application.Info.Title, My.Application.Info.Version.ToString)
 
             ' No base addresses are given here, so WCF takes each host's addresses and endpoints
             ' from the application configuration for that service type.
@@ -76,13 +76,13 @@ Public Class SvcMain
             mCoreUIHost.Open()
 
             ' The system manager starts only after all three hosts have opened. If any step
-            ' throws, the error is logged and not rethrown, so the service still reports as
-            ' started.
+            ' throws, the error is logged and rethrown, so the service fails to start.
             mSysMgr = New SystemManager
             mSysMgr.Start()
 
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Danger, "ERROR: {0}", ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -100,10 +100,10 @@ Public Class SvcMain
 
     Protected Overrides Sub OnStop()
         ' The hosts are closed before the manager threads stop, so no service call arrives while
-        ' the system manager is shutting down.
-        mCoreHost.Close()
-        mCoreEmbeddedHost.Close()
-        mCoreUIHost.Close()
+        ' the system manager is shutting down. An expired build opened none of them.
+        mCoreHost?.Close()
+        mCoreEmbeddedHost?.Close()
+        mCoreUIHost?.Close()
         ThreadManager.ShutdownThreads(5000, mSysMgr)
     End Sub
 

@@ -275,10 +275,13 @@ Public Class SystemManager
         ' during shutdown.
         RemoveHandler CabineTrackCoreService.DBConnectionStateChange, AddressOf DBStateChanged
 
-        RemoveHandler mStnMgr.StationChanged, AddressOf mStnMgr_StationChanged
-        mStnMgr.Shutdown()
-        ' This blocks until the station manager has finished shutting down.
-        mStnMgr.WaitForShutdown()
+        ' The station manager is missing when InitManager failed before creating it.
+        If mStnMgr IsNot Nothing Then
+            RemoveHandler mStnMgr.StationChanged, AddressOf mStnMgr_StationChanged
+            mStnMgr.Shutdown()
+            ' This blocks until the station manager has finished shutting down.
+            mStnMgr.WaitForShutdown()
+        End If
 
     End Sub
 

@@ -19,18 +19,18 @@ Public Class TagStructureTests
 
     <Fact>
     Public Sub HexWithAfiOutsideSevenToTenIsRefused()
-        Assert.Throws(Of ArgumentException)(Function() Zenvilix128.TryConvertTagHexToZenvilix128("410B" & PalletHex.Substring(4)))
+        Assert.Null(Zenvilix128.TryConvertTagHexToZenvilix128("410B" & PalletHex.Substring(4)))
         Assert.Null(Zenvilix128.TryConvertTagHexToZenvilix128("not hex"))
         Assert.Null(Zenvilix128.TryConvertTagHexToZenvilix128(""))
     End Sub
 
     <Fact>
-    Public Sub TagDataDecodesOnlyAsSixEpcWords()
-        Dim Words() As UInt16 = {&H410A, 0, 0, 0, &H19, 0, 5}
+    Public Sub TagDataDecodesOnlyAsEightEpcWords()
+        Dim Words() As UInt16 = {&H410A, 0, 0, 0, 0, 0, &H19, 0, 5}
         Dim Tag = Zenvilix128.TryConvertTagDataToZenvilix128(Words)
         Assert.Equal(100S, Tag.IdType)
         Assert.Equal(5, Tag.UnitId)
-        Assert.Null(Zenvilix128.TryConvertTagDataToZenvilix128(New UInt16() {&H410A, 0, 0}))
+        Assert.Null(Zenvilix128.TryConvertTagDataToZenvilix128(New UInt16() {&H410A, 0, 0, 0, &H19, 0, 5}))
         ' A PC of another length is not a Zenvilix-128 tag.
         Assert.Null(Zenvilix128.TryConvertTagDataToZenvilix128(&H3000, New UInt16(5) {}))
     End Sub
@@ -102,6 +102,7 @@ Public Class TagStructureTests
         Assert.True(Zenvilix128.IsValidGen2PC(&H4109))
         Assert.False(Zenvilix128.IsValidGen2PC(&H4009))
         Assert.False(Zenvilix128.IsValidGen2PC(&H3109))
+        Assert.False(Zenvilix128.IsValidGen2PC(&H4110))
         Dim Tag As New Zenvilix128(Zenvilix128.FilterValues.SingleItem, 3)
         Tag.FilterValue = Zenvilix128.FilterValues.Pallet
         Assert.Equal(CUShort(&H410A), Tag.ProtocolControl)

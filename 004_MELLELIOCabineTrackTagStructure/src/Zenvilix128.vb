@@ -341,13 +341,13 @@ Partial Public Class Zenvilix128
         If Data Is Nothing Then
             Return Nothing
         Else
-            ' Only seven words are accepted, one PC word followed by six EPC words; any other
+            ' Only nine words are accepted, one PC word followed by eight EPC words; any other
             ' length, including empty, returns Nothing.
             Select Case Data.Length
-                Case 3 + 4
+                Case 1 + 8
                     Dim Gen2PC As UInt16 = Data(0)
                     ' Word 0 is the PC; the words after it are passed on as EPC data.
-                    Dim EPCData() As UInt16 = ArrayEx.GetSubset(Data, 1, 6)
+                    Dim EPCData() As UInt16 = ArrayEx.GetSubset(Data, 1, 8)
                     Return TryConvertTagDataToZenvilix128(Gen2PC, EPCData)
                 Case Else
                     Return Nothing
@@ -369,10 +369,10 @@ Partial Public Class Zenvilix128
         If EPCData Is Nothing Then
             Return Nothing
         Else
-            ' The EPC data must be exactly six words; any other length returns Nothing without
-            ' parsing.
+            ' The EPC data must be exactly eight words (128 bits); any other length returns Nothing
+            ' without parsing.
             Select Case EPCData.Length
-                Case 6
+                Case 8
                     ' TryCast gives Nothing when the factory decodes the data as some other
                     ' encoding.
                     Return TryCast(TryConvertTagDataToEPCEncoding(
@@ -431,9 +431,12 @@ Partial Public Class Zenvilix128
 
             EPCEConding = TryConvertTagHexToEPCEncoding(HexString)
             If EPCEConding IsNot Nothing Then
-                ' An AFI outside 7 to 10 makes this constructor throw ArgumentException; that
-                ' exception is not turned into Nothing here.
-                TagData = New Zenvilix128(EPCEConding.ProtocolControl, EPCEConding.GetEPCData)
+                ' An AFI outside 7 to 10 makes this constructor throw ArgumentException: not a
+                ' Zenvilix-128 tag, so Nothing is returned.
+                Try
+                    TagData = New Zenvilix128(EPCEConding.ProtocolControl, EPCEConding.GetEPCData)
+                Catch ex As ArgumentException
+                End Try
             End If
 
             If TagData IsNot Nothing Then
@@ -612,6 +615,7 @@ Partial Public Class Zenvilix128
         Dim AFI As Byte = GetAFIFromPC(Gen2PC)
         Try
             Dim FilterValue As FilterValues = AFIToFilterValue(AFI)
+            ValidateFilterValue(FilterValue)
         Catch ex As Exception
             Return False
         End Try

@@ -5,12 +5,7 @@ Module Program
     Sub Main(Args() As String)
         For Each Arg In Args
             Dim Tag As Zenvilix128 = Nothing
-            Try
-                If Not Zenvilix128.TryParseTagEncodingURI(Arg, Tag) Then Tag = Zenvilix128.TryConvertTagHexToZenvilix128(Arg)
-            Catch ex As ArgumentException
-                Console.WriteLine("{0}: refused: {1}", Arg, ex.Message.Split(ChrW(13))(0))
-                Continue For
-            End Try
+            If Not Zenvilix128.TryParseTagEncodingURI(Arg, Tag) Then Tag = Zenvilix128.TryConvertTagHexToZenvilix128(Arg)
             If Tag Is Nothing Then
                 Console.WriteLine("{0}: not a Zenvilix-128 tag", Arg)
             Else

@@ -105,8 +105,8 @@ Public Class CoreServiceTests
         Try
             Assert.True(Answered.WaitOne(15000))
             Assert.Equal(ErrorCode.InvalidActivationKey, Reply.ErrCode)
-            ' A refused activation key waits before the next try.
-            Thread.Sleep(1000)
+            ' A refused activation key waits longer than the 5 s loop before the next try.
+            Thread.Sleep(6000)
             Assert.Equal(1, Answers)
             Assert.False(Control.IsConnected)
             Assert.False(Control.LogObservation(NewObservation("refused"), Nothing))

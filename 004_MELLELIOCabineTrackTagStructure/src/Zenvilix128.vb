@@ -17,7 +17,7 @@ Partial Public Class Zenvilix128
     ''' <summary>
     ''' Defines the number of bits in the tag's EPC data.
     ''' </summary>
-    Public Const NumBits As Integer = 128 * 1
+    Public Const NumBits As Integer = 128
     ''' <summary>
     ''' Defines the EPC tag encoding scheme name.
     ''' </summary>
@@ -62,7 +62,7 @@ Partial Public Class Zenvilix128
     ''' <summary>
     ''' Defines the maximum value of the Filter Value field.
     ''' </summary>
-    Public Const MaxFilterValue As Byte = 8 - 1
+    Public Const MaxFilterValue As Byte = 7
     ''' <summary>
     ''' Defines the minimum value of the ID Type segment.
     ''' </summary>
@@ -92,9 +92,9 @@ Partial Public Class Zenvilix128
     ''' </ol>
     ''' </remarks>
     Public Const UriRegexPatternTagBody As String =
-        "[0-3]" & "\." &
-        "(?:[1][2][0-7]|[1][0-1][0-9]|[1-9][0-9]|[0][0][1-9])" & "\." &
-        "[0-9]{10}"
+        UriRegexPatternFilterValue & "\." &
+        "(?:" & UriRegexPatternIdType & ")" & "\." &
+        UriRegexPatternUnitId
     ''' <summary>
     ''' Defines a complete regular expression pattern for this class's tag
     ''' in a tag URI.
@@ -181,10 +181,10 @@ Partial Public Class Zenvilix128
     ''' </summary>
     Public Property IdType() As Short
         Get
-            Return CShort(MyBase.GetEPCField("IdType", 36, 30, 1UL, 127UL))
+            Return CShort(MyBase.GetEPCField("IdType", 36, 30, MinIDType, MaxIDType))
         End Get
         Set(ByVal value As Short)
-            MyBase.SetEPCField("IdType", 36, 30, 1UL, 127UL, CULng(value))
+            MyBase.SetEPCField("IdType", 36, 30, MinIDType, MaxIDType, CULng(value))
         End Set
     End Property
 
@@ -194,10 +194,10 @@ Partial Public Class Zenvilix128
     ''' </summary>
     Public Property UnitId() As Integer
         Get
-            Return CInt(CUInt(MyBase.GetEPCField("UnitId", 29, 0, 1UL, 1073741823UL)))
+            Return CInt(MyBase.GetEPCField("UnitId", 29, 0, MinUnitId, MaxUnitId))
         End Get
         Set(ByVal value As Integer)
-            MyBase.SetEPCField("UnitId", 29, 0, 1UL, 1073741823UL, CULng(value))
+            MyBase.SetEPCField("UnitId", 29, 0, MinUnitId, MaxUnitId, CULng(value))
         End Set
     End Property
 
@@ -387,7 +387,7 @@ Partial Public Class Zenvilix128
     ''' Converts a raw URI to a Zenvilix-128 tag.
     ''' </summary>
     ''' <param name="RawURI">Pure URI value, such as
-    ''' "urn:mellelio:tag:zenvilix-128:0.100.1234567890".</param>
+    ''' "urn:mellelio:tag:zenvilix-128:0.100.0123456789".</param>
     ''' <returns>Decoded Zenvilix-128 tag reference if success, otherwise Nothing
     ''' (on error).</returns>
     Public Shared Function TryConvertRawURItoZenvilix128(ByVal RawURI As String) _
@@ -426,24 +426,19 @@ Partial Public Class Zenvilix128
                 HexString = "0x" & HexString
             End If
 
-            Dim EPCEConding As EPCEncoding = Nothing
             Dim TagData As Zenvilix128 = Nothing
 
-            EPCEConding = TryConvertTagHexToEPCEncoding(HexString)
-            If EPCEConding IsNot Nothing Then
+            Dim Encoding As EPCEncoding = TryConvertTagHexToEPCEncoding(HexString)
+            If Encoding IsNot Nothing Then
                 ' An AFI outside 7 to 10 makes this constructor throw ArgumentException: not a
                 ' Zenvilix-128 tag, so Nothing is returned.
                 Try
-                    TagData = New Zenvilix128(EPCEConding.ProtocolControl, EPCEConding.GetEPCData)
+                    TagData = New Zenvilix128(Encoding.ProtocolControl, Encoding.GetEPCData)
                 Catch ex As ArgumentException
                 End Try
             End If
 
-            If TagData IsNot Nothing Then
-                Return TagData
-            Else
-                Return Nothing
-            End If
+            Return TagData
         End If
     End Function
 
@@ -511,8 +506,8 @@ Partial Public Class Zenvilix128
     ''' </list>
     ''' </summary>
     ''' <param name="Uri">Full or pure Tag Encoding URI, such as
-    ''' "urn:mellelio:tag:zenvilix-128:2.100.1234567890" or pure URI,
-    ''' such as "zenvilix-128:2.100.1234567890".</param>
+    ''' "urn:mellelio:tag:zenvilix-128:2.100.0123456789" or pure URI,
+    ''' such as "zenvilix-128:2.100.0123456789".</param>
     ''' <returns>Initialized Zenvilix-128 tag. If any error occurs - throws an
     ''' exception.</returns>
     Public Shared Function ParseTagEncodingURI(ByVal Uri As String) As Zenvilix128
@@ -525,17 +520,13 @@ Partial Public Class Zenvilix128
 
         If Regex.Match(Uri, UriRegexPatternTag).Success Then
             ' Index 4 after splitting on ":" is the tag body. For example,
-            ' "urn:mellelio:tag:zenvilix-128:2.100.1234567890" gives {"2", "100", "1234567890"}.
+            ' "urn:mellelio:tag:zenvilix-128:2.100.0123456789" gives {"2", "100", "0123456789"}.
             Dim GeneralData() As String =
                 Uri.Split(New Char() {":"c})(4).Split(New Char() {"."c})
             Dim FilterValue As UInt16 = GeneralData(0)
-            Dim ItemRef As UInt32 = CUShort(GeneralData(1))
+            Dim IdType As Short = CShort(GeneralData(1))
 
-            Try
-                Return New Zenvilix128(FilterValue, ItemRef) With {.UnitId = CInt(GeneralData(2))}
-            Catch ex As Exception
-                Throw ex
-            End Try
+            Return New Zenvilix128(FilterValue, IdType) With {.UnitId = CInt(GeneralData(2))}
         Else
             ' Anything that fails the full pattern throws, and TryParseTagEncodingURI turns
             ' that into False.
@@ -550,8 +541,8 @@ Partial Public Class Zenvilix128
     ''' specific coding structure defined for a Zenvilix-128 tag.
     ''' </summary>
     ''' <param name="Str">Full or pure Tag Encoding URI, such as
-    ''' "urn:mellelio:tag:zenvilix-128:2.100.1234567890" or pure URI,
-    ''' such as "zenvilix-128:2.100.1234567890".</param>
+    ''' "urn:mellelio:tag:zenvilix-128:2.100.0123456789" or pure URI,
+    ''' such as "zenvilix-128:2.100.0123456789".</param>
     ''' <param name="Tag">Initialized Zenvilix-128 tag.</param>
     ''' <returns>True if success and false otherwise.</returns>
     Public Shared Function TryParseTagEncodingURI(ByVal Str As String, _

@@ -83,7 +83,7 @@ Namespace MelleLio
                 If UriTagType Is Nothing Then
                     Return Nothing
                 Else
-                    Return "urn:" & UrnMelleLioNamespaceId & ":tag:" & UriTagType & ":"
+                    Return UriMelleLioTagTypePrefix & UriTagType & ":"
                 End If
             End Get
         End Property

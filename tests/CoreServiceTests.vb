@@ -228,7 +228,7 @@ Public Class CoreServiceTests
     Public Sub DatabaseDownIsReportedAndBroadcast()
         Dim Changed As New ManualResetEvent(False)
         Dim Handler As ServiceStateChangedDelegate = Sub(Status) If Not Status.IsOpen Then Changed.Set()
-        AddHandler CoreUICallbackHandler.ServiceStateStateChanged, Handler
+        AddHandler CoreUICallbackHandler.ServiceStateChangedEvent, Handler
         Try
             Dim UI = CoreServiceFixture.NewUIClient()
             Dim Client = CoreServiceFixture.NewClient()
@@ -247,7 +247,7 @@ Public Class CoreServiceTests
             UI.Close()
             Client.Close()
         Finally
-            RemoveHandler CoreUICallbackHandler.ServiceStateStateChanged, Handler
+            RemoveHandler CoreUICallbackHandler.ServiceStateChangedEvent, Handler
             Fixture.EnsureSqlServer()
         End Try
     End Sub

@@ -41,17 +41,17 @@ Public Class AntennaMaster
         Me.ErrMsg = ErrMsg
     End Sub
 
-    Public Sub New(StnMaster As AntennaMaster)
-        StationName = StnMaster.StationName
-        PortalName = StnMaster.PortalName
-        AntennaID = StnMaster.AntennaID
-        RFIDAntenna = StnMaster.RFIDAntenna
-        TxPower = StnMaster.TxPower
-        RxSensitivity = StnMaster.RxSensitivity
-        Enabled = StnMaster.Enabled
-        TimeStamp = StnMaster.TimeStamp
-        Me.ErrCode = StnMaster.ErrCode
-        Me.ErrMsg = StnMaster.ErrMsg
+    Public Sub New(AntMaster As AntennaMaster)
+        StationName = AntMaster.StationName
+        PortalName = AntMaster.PortalName
+        AntennaID = AntMaster.AntennaID
+        RFIDAntenna = AntMaster.RFIDAntenna
+        TxPower = AntMaster.TxPower
+        RxSensitivity = AntMaster.RxSensitivity
+        Enabled = AntMaster.Enabled
+        TimeStamp = AntMaster.TimeStamp
+        Me.ErrCode = AntMaster.ErrCode
+        Me.ErrMsg = AntMaster.ErrMsg
     End Sub
 
     Public Overrides Function ToString() As String
@@ -71,8 +71,8 @@ Public Class AntennaMaster
             sc1.Enabled = sc2.Enabled And sc1.TimeStamp = sc2.TimeStamp
     End Function
 
-    Public Function CompareTo(ByVal StnConfig As AntennaMaster) As Boolean
-        Return Compare(Me, StnConfig)
+    Public Function CompareTo(ByVal AntMaster As AntennaMaster) As Boolean
+        Return Compare(Me, AntMaster)
     End Function
 
     ''' <summary>

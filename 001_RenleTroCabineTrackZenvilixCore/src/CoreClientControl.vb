@@ -1,4 +1,3 @@
-Imports RenleTro.CabineTrack.Zenvilix.Core.CoreClient
 Imports RenleTro.Logger
 Imports RenleTro.Threading
 Imports RenleTro.Utility
@@ -346,9 +345,7 @@ Public Class CoreClientControl
     ''' <param name="reply">The Core's reply</param>
     ''' <returns>TRUE if observation ACKed, FALSE o/w</returns>
     Public Function LogDeactivate(obs As Observation, ByRef reply As CoreResponse) As Boolean
-        Dim rval As Boolean
-        rval = SendObservation(obs, reply)
-        Return rval
+        Return SendObservation(obs, reply)
     End Function
 
 #End Region ' core server - send observation
@@ -754,7 +751,7 @@ Public Class CoreClientControl
                             ' only on a non-error reply, so an unacknowledged entry stays in
                             ' the store and is offered again on a later pass.
                             For i = 0 To 7
-                                AppLogger.LogMsg(LogLevel.Details, "Distributing observation to TagStore.AckNack, self data structure starts: m_TagStore.HOMAR1BFKH state to committed")
+                                AppLogger.LogMsg(LogLevel.Details, "Distributing observation to TagStore.AckNack, self data structure starts: m_TagStore.EntriesAvailable state to committed")
                                 CommitCnt = 0
                                 SendObs = Nothing
                                 SendReply = Nothing

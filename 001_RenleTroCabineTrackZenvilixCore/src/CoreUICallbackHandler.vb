@@ -7,10 +7,10 @@ Public Class CoreUICallbackHandler
     ''' Shared events, so listeners attach to the type rather than to the instance inside the
     ''' InstanceContext, and stay attached until removed.
     ''' </summary>
-    Public Shared Event ServiceStateStateChanged As ServiceStateChangedDelegate
+    Public Shared Event ServiceStateChangedEvent As ServiceStateChangedDelegate
 
     Public Sub ServiceStateChanged(DBStatus As ServiceStatus) Implements ICoreUIServiceEvents.ServiceStateChanged
-        RaiseEvent ServiceStateStateChanged(DBStatus)
+        RaiseEvent ServiceStateChangedEvent(DBStatus)
     End Sub
 
     Public Shared Event StationEvent As StationChangedDelegate

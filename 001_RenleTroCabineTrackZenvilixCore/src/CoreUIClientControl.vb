@@ -40,7 +40,7 @@ Public Class CoreUIClientControl
 
     Private mHostStationResetEvent As ManualResetEvent
 
-    Private mSyncContext As InstanceContext
+    Private mInstanceContext As InstanceContext
 
     Private mBaseAddress As Uri
 
@@ -56,7 +56,7 @@ Public Class CoreUIClientControl
     Public ReadOnly Property IsConnected As Boolean
         Get
             ' A client in the Created state has not subscribed yet and counts as disconnected.
-            Return (Not mCore Is Nothing) AndAlso mCore.State = CommunicationState.Opened
+            Return (mCore IsNot Nothing) AndAlso mCore.State = CommunicationState.Opened
         End Get
     End Property
 
@@ -72,8 +72,8 @@ Public Class CoreUIClientControl
         pEndpointName = EndPointName
         mResetEvent = New ManualResetEvent(False)
         mHostStationResetEvent = New ManualResetEvent(False)
-        mSyncContext = New InstanceContext(New CoreUICallbackHandler)
-        mCore = New CoreUIClient(mSyncContext, pEndpointName)
+        mInstanceContext = New InstanceContext(New CoreUICallbackHandler)
+        mCore = New CoreUIClient(mInstanceContext, pEndpointName)
     End Sub
 
     Protected Sub Connect()
@@ -86,7 +86,7 @@ Public Class CoreUIClientControl
                 Return mCore.GetAllStations
             End If
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Error, "GetAllStations: {0}", New Object() {ex})
+            AppLogger.LogMsg(LogLevel.Error, "GetAllStations: {0}", ex)
         End Try
         ' Disconnection and call errors both give an empty list, so callers cannot tell them
         ' apart.
@@ -99,7 +99,7 @@ Public Class CoreUIClientControl
                 mCore.UpdateStationList()
             End If
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Error, "UpdateStationList: {0}", New Object() {ex})
+            AppLogger.LogMsg(LogLevel.Error, "UpdateStationList: {0}", ex)
         End Try
     End Sub
 
@@ -153,7 +153,7 @@ Public Class CoreUIClientControl
                         RaiseEvent ConnectionStatusChanged(Me, False)
                         ' A closed or aborted proxy cannot be reopened, so a new one is built on
                         ' the same InstanceContext and keeps the same callback handler.
-                        mCore = New CoreUIClient(mSyncContext, pEndpointName)
+                        mCore = New CoreUIClient(mInstanceContext, pEndpointName)
                         ConnectWatch = Stopwatch.StartNew()
                     End If
 
@@ -187,7 +187,7 @@ Public Class CoreUIClientControl
                     End If
                 End If
             Catch ex As Exception
-                AppLogger.LogMsg(LogLevel.Error, "Error in the core UI client thread: {0}", New Object() {ex})
+                AppLogger.LogMsg(LogLevel.Error, "Error in the core UI client thread: {0}", ex)
             End Try
         Loop While Not IsShutdown
 

@@ -136,9 +136,7 @@ Public MustInherit Class CoreMessage
     <IgnoreDataMember>
     Public ReadOnly Property IsError As Boolean
         Get
-            ' IsError compares against zero, so ErrorCode.Success must stay zero or every fresh
-            ' message would read as an error.
-            Return CUInt(Me.ErrCode) <> 0
+            Return Me.ErrCode <> ErrorCode.Success
         End Get
     End Property
 
@@ -152,9 +150,9 @@ Public MustInherit Class CoreMessage
     <IgnoreDataMember>
     Public ReadOnly Property IsTxError As Boolean
         Get
-            ' Codes 11 and above count as transmission errors; codes 1 to 10 are errors with
-            ' IsTxError False. New enum values must respect this boundary.
-            Return CInt(Me.ErrCode) >= 11
+            ' ServerFault and the codes after it count as transmission errors; the codes before
+            ' it are errors with IsTxError False. New enum values must respect this boundary.
+            Return Me.ErrCode >= ErrorCode.ServerFault
         End Get
     End Property
 

@@ -161,7 +161,7 @@ Public Class frmMain
             'Disconnect event handlers
             RemoveHandler mCoreUIClientControl.ConnectionStatusChanged, AddressOf mCoreUICC_ConnectionStatusChanged
             RemoveHandler CoreUICallbackHandler.StationEvent, AddressOf lcStationEvent
-            RemoveHandler CoreUICallbackHandler.ServiceStateStateChanged, AddressOf lcServiceStateChanged
+            RemoveHandler CoreUICallbackHandler.ServiceStateChangedEvent, AddressOf lcServiceStateChanged
 
             ' With the shown waits and sleeps, each component can take up to 3.2 s, and the UI
             ' thread is blocked while the form closes.
@@ -737,7 +737,7 @@ Public Class frmMain
 
                         AddHandler mCoreUIClientControl.ConnectionStatusChanged, AddressOf mCoreUICC_ConnectionStatusChanged
                         AddHandler CoreUICallbackHandler.StationEvent, AddressOf lcStationEvent
-                        AddHandler CoreUICallbackHandler.ServiceStateStateChanged, AddressOf lcServiceStateChanged
+                        AddHandler CoreUICallbackHandler.ServiceStateChangedEvent, AddressOf lcServiceStateChanged
 
                         mCoreUIClientControl.Start()
 
@@ -753,7 +753,7 @@ Public Class frmMain
                         If mCoreUIClientControl IsNot Nothing Then
                             RemoveHandler mCoreUIClientControl.ConnectionStatusChanged, AddressOf mCoreUICC_ConnectionStatusChanged
                             RemoveHandler CoreUICallbackHandler.StationEvent, AddressOf lcStationEvent
-                            RemoveHandler CoreUICallbackHandler.ServiceStateStateChanged, AddressOf lcServiceStateChanged
+                            RemoveHandler CoreUICallbackHandler.ServiceStateChangedEvent, AddressOf lcServiceStateChanged
                         End If
 
                         ' Rows are rebuilt by the upsert in UpdateStnInGrdView once the client

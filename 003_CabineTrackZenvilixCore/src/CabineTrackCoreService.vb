@@ -806,11 +806,7 @@ Public Class CabineTrackCoreService
 		Return InternalUpdateAntenna(AntMaster)
 	End Function
 	Public Function InternalUpdateAntenna(AntMaster As AntennaMaster) As Boolean
-		Dim fIsSuccess As Boolean = False
-		If UpdateAntennaPort(AntMaster) Then
-			fIsSuccess = True
-		End If
-		Return fIsSuccess
+		Return UpdateAntennaPort(AntMaster)
 	End Function
 
 #End Region 'Antenna Port Master Access
@@ -821,11 +817,7 @@ Public Class CabineTrackCoreService
 		Return InternalUpdateStationPort(StnMaster)
 	End Function
 	Public Function InternalUpdateStationPort(StnMaster As StationMaster) As Boolean
-		Dim fIsSuccess As Boolean = False
-		If UpdateStationMaster(StnMaster) Then
-			fIsSuccess = True
-		End If
-		Return fIsSuccess
+		Return UpdateStationMaster(StnMaster)
 	End Function
 
 #End Region 'Stations Master Access

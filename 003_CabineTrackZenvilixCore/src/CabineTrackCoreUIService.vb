@@ -31,7 +31,7 @@ Public Class CabineTrackCoreUIService
     End Sub
 
 
-    Private Shared Sub SystemManagerBroadcastStationChanged(o As StationEventType, p As StationInfo)
+    Private Shared Sub SystemManagerBroadcastStationChanged(EventType As StationEventType, StnInfo As StationInfo)
 
         ' Failed channels are gathered here and removed only after the loop, because removing from
         ' EventList during For Each would throw InvalidOperationException.
@@ -41,7 +41,7 @@ Public Class CabineTrackCoreUIService
                 Try
                     ' Callbacks run while the lock is held, so a slow client also delays
                     ' Subscribe, Unsubscribe and the other broadcast.
-                    evt.StationChanged(o, p)
+                    evt.StationChanged(EventType, StnInfo)
                 Catch ex As CommunicationException
                     DeadList.Add(evt)
                     AppLogger.LogMsg(LogLevel.DebugInfo, "Communication Error.  Dropping callback channel." + ex.Message + ex.StackTrace)
@@ -56,10 +56,10 @@ Public Class CabineTrackCoreUIService
         PruneEventList(DeadList)
     End Sub
 
-    Private Shared Sub SystemManagerDatabaseConnectionStateChanged(o As ServiceStatus)
+    Private Shared Sub SystemManagerDatabaseConnectionStateChanged(Status As ServiceStatus)
 
         If (AppLogger.MaxLogLevel > 3) Then
-            AppLogger.LogMsg(LogLevel.DebugInfo, "New ServiceStateChanged Event triggered {0}-{1} - {2}", o.ServiceName, o.state.ToString, o.IsOpen.ToString)
+            AppLogger.LogMsg(LogLevel.DebugInfo, "New ServiceStateChanged Event triggered {0}-{1} - {2}", Status.ServiceName, Status.state.ToString, Status.IsOpen.ToString)
         End If
 
         Dim DeadList As New List(Of ICoreUIServiceEvents)()
@@ -69,9 +69,9 @@ Public Class CabineTrackCoreUIService
         SyncLock EventList
 
             For Each evt In EventList
-                AppLogger.LogMsg(LogLevel.DebugInfo, "Raising CoreUIService.ServiceStateChanged() Message for {0} - {1}.  Service is {2}", o.ServiceName, o.state.ToString, o.IsOpen.ToString)
+                AppLogger.LogMsg(LogLevel.DebugInfo, "Raising CoreUIService.ServiceStateChanged() Message for {0} - {1}.  Service is {2}", Status.ServiceName, Status.state.ToString, Status.IsOpen.ToString)
                 Try
-                    evt.ServiceStateChanged(o)
+                    evt.ServiceStateChanged(Status)
                 Catch ex As CommunicationException
                     DeadList.Add(evt)
                     AppLogger.LogMsg(LogLevel.DebugInfo, "Communication Error.  Dropping callback channel {0}:{1}", ex.Message, ex.StackTrace)
@@ -115,14 +115,14 @@ Public Class CabineTrackCoreUIService
     End Function
 
     Public Function GetStationList() As System.Collections.Generic.List(Of StationMaster) Implements ICoreUIService.GetStationList
-        Dim llStationMaster As List(Of StationMaster) = Nothing
+        Dim StationMasterList As List(Of StationMaster) = Nothing
         ' Returns Nothing rather than an empty list when the lookup fails, so callers can tell a
         ' failure from no stations.
-        If Not CabineTrackCoreService.GetStationMasterList(llStationMaster) Then
+        If Not CabineTrackCoreService.GetStationMasterList(StationMasterList) Then
             Return Nothing
         End If
 
-        Return llStationMaster
+        Return StationMasterList
 
     End Function
 
@@ -141,12 +141,12 @@ Public Class CabineTrackCoreUIService
     End Function
 
     Public Function GetAntennaMasterList(StationName As String) As System.Collections.Generic.List(Of AntennaMaster) Implements ICoreUIService.GetAntennaMasterList
-        Dim lllAntMstrs As List(Of AntennaMaster) = Nothing
+        Dim AntMstrList As List(Of AntennaMaster) = Nothing
         ' Nothing means the lookup failed. An empty list means the station has no antennas.
-        If Not CabineTrackCoreService.GetAntennaListByStation(StationName, lllAntMstrs) Then
+        If Not CabineTrackCoreService.GetAntennaListByStation(StationName, AntMstrList) Then
             Return Nothing
         End If
-        Return lllAntMstrs
+        Return AntMstrList
     End Function
 
     Public Function GetAntennaMasterByStationAndAntID(StationName As String, AntId As Integer) As AntennaMaster Implements ICoreUIService.GetAntennaMasterByStationAndAntID
@@ -165,30 +165,30 @@ Public Class CabineTrackCoreUIService
         Return CabineTrackCoreService.DeleteAntenna(StnName, AntId)
     End Function
 
-    Private Sub RegisterCallbackHandler(o As ICoreUIServiceEvents)
+    Private Sub RegisterCallbackHandler(Channel As ICoreUIServiceEvents)
         SyncLock EventList
             ' Nothing is ignored. Duplicates are not checked, so subscribing twice delivers each
             ' event twice.
-            If o IsNot Nothing Then
-                EventList.Add(o)
+            If Channel IsNot Nothing Then
+                EventList.Add(Channel)
             End If
         End SyncLock
 
     End Sub
 
-    Private Shared Sub RemoveCallbackHandler(o As ICoreUIServiceEvents)
+    Private Shared Sub RemoveCallbackHandler(Channel As ICoreUIServiceEvents)
         SyncLock EventList
             Try
-                EventList.Remove(o)
+                EventList.Remove(Channel)
             Catch ex As Exception
 
             End Try
         End SyncLock
     End Sub
 
-    Private Shared Sub PruneEventList(o As List(Of ICoreUIServiceEvents))
-        If o.Count > 0 Then
-            For Each evt In o
+    Private Shared Sub PruneEventList(DeadList As List(Of ICoreUIServiceEvents))
+        If DeadList.Count > 0 Then
+            For Each evt In DeadList
                 Try
                     RemoveCallbackHandler(evt)
                 Catch ex As Exception
@@ -196,7 +196,7 @@ Public Class CabineTrackCoreUIService
                 End Try
             Next
             ' Empties the caller's list after pruning.
-            o.Clear()
+            DeadList.Clear()
         End If
     End Sub
 

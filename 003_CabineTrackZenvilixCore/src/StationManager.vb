@@ -17,7 +17,7 @@ Public Class StationManager
 
 #Region "Constants"
     ''' <summary>
-    ''' Unused in the code shown. Idle detection uses STATION_IDLE_DETECT_TIMEOUT_MS instead.
+    ''' Unused. Idle detection uses STATION_IDLE_DETECT_TIMEOUT_MS instead.
     ''' </summary>
     Const STATION_TX_DETECT_TIMEOUT_MS As Integer = 50000
     ''' <summary>
@@ -177,7 +177,6 @@ Public Class StationManager
     ''' ThreadMain retry.
     ''' </summary>
     Protected Function InitManager() As Boolean
-        Dim RetVal As Boolean = False
 
         LogMsgUncond(LogLevel.INFO, "StationManager.ThreadMain: Starting Station Manager.")
 
@@ -197,8 +196,7 @@ Public Class StationManager
         mCheckForIdleStationsTimer.Enabled = True
         AddHandler mCheckForIdleStationsTimer.Elapsed, AddressOf OnCheckForIdleStations
 
-        RetVal = True
-        Return RetVal
+        Return True
 
     End Function
 
@@ -498,7 +496,7 @@ Public Class StationManager
             End SyncLock
 
         Catch ex As Exception
-            LogMsg(LogLevel.EXCEPT, "StationManager.ResetAllStations: Exception in resetting Stations.", ex)
+            LogMsg(LogLevel.EXCEPT, "StationManager.CheckForIdleStations: Exception in checking for idle Stations.", ex)
         End Try
     End Sub
 

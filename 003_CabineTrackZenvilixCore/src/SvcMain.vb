@@ -47,7 +47,7 @@ Public Class SvcMain
             ' The first message above goes to whatever loggers existed before this point. From
             ' here on, only the Windows event log logger receives messages.
             AppLogger.Clear()
-            AppLogger.Add(New WindowsEventLogLogger(LogLevel.Info, "CabinetTrack.MelronorCore", "CabinetTrack"))
+            AppLogger.Add(New WindowsEventLogLogger(LogLevel.Info, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
 
             AppLogger.LogMsgUncond(LogLevel.Info, "CabinetTrack Core Service Version {1}", My.Application.Info.Title, My.Application.Info.Version.ToString)
 
@@ -113,7 +113,7 @@ Public Class SvcMain
     ''' </summary>
     Friend Shared Function InitializeLogging(ByVal LogLvl As RenleTro.Logger.LogLevel)
         AppLogger.Clear()
-        AppLogger.Add(New WindowsEventLogLogger(LogLvl, "CabinetTrack.MelronorCore", "CabinetTrack"))
+        AppLogger.Add(New WindowsEventLogLogger(LogLvl, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
 
         Return True
     End Function

@@ -212,7 +212,7 @@ Public Class SystemManager
     Public Shared Function GetAllStations() As List(Of StationInfo)
         Dim lStns As List(Of StationInfo)
 
-        If mStnMgr Is Nothing = False Then
+        If mStnMgr IsNot Nothing Then
             lStns = mStnMgr.GetStationList
         Else
             lStns = New List(Of StationInfo)
@@ -227,7 +227,7 @@ Public Class SystemManager
     ''' </summary>
     Public Shared Function UpdateStationList() As Boolean
         Dim bRet As Boolean
-        If mStnMgr Is Nothing = False Then
+        If mStnMgr IsNot Nothing Then
             mStnMgr.UpdateStationList()
             bRet = True
         Else

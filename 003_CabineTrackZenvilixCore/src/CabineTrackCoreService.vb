@@ -1990,7 +1990,7 @@ Public Class CabineTrackCoreService
 		Return TagTypes
 	End Function
 
-	Friend Shared Function TryConnect(ConnectionString As String)
+	Friend Shared Function TryConnect(ConnectionString As String) As Boolean
 		Dim fOpenSuccess As Boolean = False
 		Using cnx As New SqlConnection(ConnectionString)
 			fOpenSuccess = TryCoreDBConnect(cnx)

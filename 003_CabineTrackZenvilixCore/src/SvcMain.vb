@@ -108,10 +108,9 @@ Public Class SvcMain
     End Sub
 
     ''' <summary>
-    ''' This replaces every logger with one event log logger at the given level. The function has no
-    ''' declared type, so True is returned as Object.
+    ''' This replaces every logger with one event log logger at the given level.
     ''' </summary>
-    Friend Shared Function InitializeLogging(ByVal LogLvl As RenleTro.Logger.LogLevel)
+    Friend Shared Function InitializeLogging(ByVal LogLvl As RenleTro.Logger.LogLevel) As Boolean
         AppLogger.Clear()
         AppLogger.Add(New WindowsEventLogLogger(LogLvl, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
 

@@ -148,10 +148,10 @@ Public Class AppConfig
 
 
     Public Sub SetDefaults()
-        VerboseLoggingEnabled = False
-        PathToTVNC = "C:\Mellelio\TightVNC\tvnviewer.exe"
-        AntennaViewOrder = ""
-        StationViewOrder = ""
+        VerboseLoggingEnabled = DefaultVerboseLoggingEnabled
+        PathToTVNC = DefaultPathToTVNC
+        AntennaViewOrder = DefaultAntennaViewOrder
+        StationViewOrder = DefaultStationViewOrder
 
         Bounds = DefaultBounds
         WindowState = DefaultWindowState

@@ -7,18 +7,18 @@ Imports System.Threading
 Friend Class ControlApp
     Inherits WindowsFormsApplicationBase
 
-    Private Shared _appForm As ControlApp
+    Private Shared _app As ControlApp
 
     <STAThread()>
     Public Shared Sub Main(args As String())
-        _appForm = New ControlApp()
+        _app = New ControlApp()
 
-        _appForm.Run(args)
+        _app.Run(args)
 
     End Sub
 
     Public Shared Function GetInstance() As ControlApp
-        Return _appForm
+        Return _app
     End Function
 
     Public Sub New()
@@ -32,16 +32,16 @@ Friend Class ControlApp
 
     ' Closes the SplashScreen.
     Public Shared Sub CloseSplashScreen()
-        If Not _appForm.SplashScreen Is Nothing Then
-            If _appForm.SplashScreen.InvokeRequired Then
-                _appForm.SplashScreen.Invoke(New MethodInvoker(AddressOf ControlApp.CloseSplashScreen))
+        If Not _app.SplashScreen Is Nothing Then
+            If _app.SplashScreen.InvokeRequired Then
+                _app.SplashScreen.Invoke(New MethodInvoker(AddressOf ControlApp.CloseSplashScreen))
             Else
-                _appForm.SplashScreen.Close()
+                _app.SplashScreen.Close()
             End If
         End If
     End Sub
 
-''' <summary>True when the console runs in a remote (terminal server) session.</summary>
+    ''' <summary>True when the console runs in a remote (terminal server) session.</summary>
     Public Shared Function IsRemoteSession() As Boolean
         Return SystemInformation.TerminalServerSession
     End Function

@@ -19,7 +19,7 @@ Public Class DBManager
             client.Close()
             Return ret
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Error, $"Cannot GetStationList", ex)
+            AppLogger.LogMsg(LogLevel.Error, "Cannot GetStationList", ex)
             client?.Abort()
         End Try
 
@@ -38,7 +38,7 @@ Public Class DBManager
             client.Close()
         Catch ex As Exception
             client?.Abort()
-            AppLogger.LogMsg(LogLevel.Error, $"UpdateStation", ex)
+            AppLogger.LogMsg(LogLevel.Error, "UpdateStation", ex)
         End Try
 
         Return ret
@@ -55,7 +55,7 @@ Public Class DBManager
             ret = client.InsertStation(StnInfo)
             client.Close()
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Error, $"InsertStation", ex)
+            AppLogger.LogMsg(LogLevel.Error, "InsertStation", ex)
             client?.Abort()
         End Try
         Return ret
@@ -72,7 +72,7 @@ Public Class DBManager
             ret = client.DeleteStation(LineNumber)
             client.Close()
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Error, $"DeleteStation", ex)
+            AppLogger.LogMsg(LogLevel.Error, "DeleteStation", ex)
             client?.Abort()
         End Try
         Return ret

@@ -108,7 +108,7 @@ Public Class FrmEditAntenna
         AddHandler mValidator.ControlValidated, AddressOf OnControlValidated
         ' get default values, if AntMaster is empty use default values
         Dim antenna As New AntennaMaster
-        If Not mAntennaMaster Is Nothing Then antenna = mAntennaMaster
+        If mAntennaMaster IsNot Nothing Then antenna = mAntennaMaster
         If antenna.AntennaID = 0 Then antenna.AntennaID = 1
         mValidator.AddCustomRegEx(txtPortal, antenna.PortalName, mStationRegEx, True)
         mValidator.AddInteger(txtAntennaID, If(antenna.AntennaID = Nothing, 1, antenna.AntennaID), 1, 128, False, False)
@@ -125,19 +125,19 @@ Public Class FrmEditAntenna
 
     Private Function validInputFields() As Boolean
 
-        Dim sLastupdated As String = txtAntennaID.Text.Trim()
+        Dim sAntennaID As String = txtAntennaID.Text.Trim()
 
         For Each antenna As AntennaMaster In mAntennaList
-            If sLastupdated = antenna.AntennaID Then
+            If sAntennaID = antenna.AntennaID Then
                 ' mAntennaId is zero when adding; when editing, the antenna's own ID is skipped so
                 ' keeping it is not a duplicate.
-                If (Not (mAntennaId = 0) And (mAntennaId = sLastupdated)) Then
+                If (Not (mAntennaId = 0) And (mAntennaId = sAntennaID)) Then
                     Continue For
                 End If
 
                 ' antenna ID already exists
                 Dim sMsg As String =
-                    $"An Antenna ID  with the specified value /'{sLastupdated}'  already exists in database. Please enter a unique Antenna Id"
+                    $"An Antenna ID  with the specified value /'{sAntennaID}'  already exists in database. Please enter a unique Antenna Id"
 
                 MessageBox.Show(sMsg,
                     "Antenna ID already exists", MessageBoxButtons.OK,

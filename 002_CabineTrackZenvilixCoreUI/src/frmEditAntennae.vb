@@ -7,8 +7,8 @@ Public Class frmEditAntennae
 
   Private _antMasterChanged As Boolean
   Private _antViewOrderChanged As Boolean
-  Private dragNewX As Integer
-  Private dragNewY As Integer
+  Private mouseX As Integer
+  Private mouseY As Integer
   Private _stationList As New List(Of StationMaster)
 
 #End Region
@@ -48,8 +48,8 @@ Public Class frmEditAntennae
 
   Private Sub lvwAntennae_MouseUp(sender As Object, e As MouseEventArgs) Handles lvwAntennae.MouseUp
 
-    dragNewX = e.X
-    dragNewY = e.Y
+    mouseX = e.X
+    mouseY = e.Y
 
   End Sub
 
@@ -58,7 +58,7 @@ Public Class frmEditAntennae
   ''' </summary>
   Private Sub lvwAntennae_DoubleClick(sender As Object, e As EventArgs) Handles lvwAntennae.DoubleClick
 
-    If lvwAntennae.HitTest(dragNewX, dragNewY) IsNot Nothing Then
+    If lvwAntennae.HitTest(mouseX, mouseY) IsNot Nothing Then
 
       EditAisleAntennaConfig()
 
@@ -113,12 +113,12 @@ Public Class frmEditAntennae
 
     _stationList = DBManager.GetStationList
 
-    For Each thePackage In _stationList
+    For Each theStation In _stationList
 
       ' Stations with a blank name are not offered in the dropdown.
-      If thePackage.Name <> "" Then
+      If theStation.Name <> "" Then
 
-        cbStationList.Properties.Items.Add(thePackage.Name)
+        cbStationList.Properties.Items.Add(theStation.Name)
 
       End If
 
@@ -215,7 +215,7 @@ Public Class frmEditAntennae
       CreateAisleAntennaConfig()
     Else
 
-      MessageBox.Show($"Please Select a Station from the ""Select Station"" Dropdown.", "Add Antenna", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+      MessageBox.Show("Please Select a Station from the ""Select Station"" Dropdown.", "Add Antenna", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
     End If
 
@@ -289,7 +289,7 @@ Public Class frmEditAntennae
 
     ' Antennae not named in the saved order go after the ordered ones, in the order the database
     ' returned them.
-    If Not antennae Is Nothing Then
+    If antennae IsNot Nothing Then
 
       For Each antenna As AntennaMaster In antennae
 
@@ -353,9 +353,8 @@ Public Class frmEditAntennae
     If theAntenna Is Nothing Then Return False
 
     Dim theChanged = False
-    Dim theAntAntenna As AntennaMaster = theAntenna
 
-    Using theForm As New FrmEditAntenna(theAntAntenna, AntennaeDBManager.GetAntennaMasterList(cbStationList.Text), cbStationList.Text, _stationList)
+    Using theForm As New FrmEditAntenna(theAntenna, AntennaeDBManager.GetAntennaMasterList(cbStationList.Text), cbStationList.Text, _stationList)
 
       If theForm.ShowDialog = DialogResult.OK Then
 
@@ -424,8 +423,6 @@ Public Class frmEditAntennae
       If theForm.ShowDialog = DialogResult.OK Then
 
         theAntenna = theForm.AntMaster
-
-        Dim count = lvwAntennae.Items.Count
 
         If AntennaeDBManager.EditAisleAntennaConfigDB(theAntenna, "Creating") Then
 
@@ -593,7 +590,7 @@ Public Class frmEditAntennae
 
       Dim theAntenna = TryCast(theItem.Tag, AntennaMaster)
 
-      If theAntenna Is Nothing = False Then
+      If theAntenna IsNot Nothing Then
 
         tempView.Add(theAntenna.AntennaID)
 
@@ -601,12 +598,12 @@ Public Class frmEditAntennae
 
     Next
 
-    Dim listView = String.Join(",", tempView.ToArray)
+    Dim newOrder = String.Join(",", tempView.ToArray)
 
     ' An empty list, with no station selected yet, keeps the saved order.
-    If tempView.Count > 0 AndAlso listView <> App.Configuration.AntennaViewOrder Then
+    If tempView.Count > 0 AndAlso newOrder <> App.Configuration.AntennaViewOrder Then
 
-      App.Configuration.AntennaViewOrder = listView
+      App.Configuration.AntennaViewOrder = newOrder
 
       _antViewOrderChanged = True
 

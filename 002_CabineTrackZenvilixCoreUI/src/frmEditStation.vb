@@ -2,8 +2,6 @@ Imports RenleTro
 Imports RenleTro.CabineTrack
 Imports RenleTro.CabineTrack.Zenvilix
 Imports RenleTro.CabineTrack.Zenvilix.Core
-Imports RenleTro.CabineTrack.Zenvilix.CoreUI
-Imports RenleTro.CabineTrack.Zenvilix.CoreUI.Utils
 Imports RenleTro.Logger
 Imports RenleTro.Windows.Forms
 Imports System.Text
@@ -162,31 +160,31 @@ Public Class frmEditStation
         '     but we still need to 
         '     initialize a new instance of the Station so that the user has
         '     default values we can show the user.
-        Dim vSoftware As New StationMaster
+        Dim vStation As New StationMaster
 
         'Assign mvStation if this is an Edit (i.e. if we're EDITING an existing mvStation):
         '---------------------------------------------------------------------------------
-        If mvStation IsNot Nothing Then vSoftware = mvStation
+        If mvStation IsNot Nothing Then vStation = mvStation
 
 
         ' An unrecognised or empty StationType leaves the designer default, which is Portal
         ' checked.
-        If vSoftware IsNot Nothing AndAlso vSoftware.StationType = "Portal" Then
+        If vStation IsNot Nothing AndAlso vStation.StationType = "Portal" Then
             chkPortalType.Checked = True
             chkHerculesType.Checked = False
             chkMobileType.Checked = False
             chkEclipseType.Checked = False
-        ElseIf vSoftware IsNot Nothing AndAlso vSoftware.StationType = "Hercules" Then
+        ElseIf vStation IsNot Nothing AndAlso vStation.StationType = "Hercules" Then
             chkHerculesType.Checked = True
             chkPortalType.Checked = False
             chkEclipseType.Checked = False
             chkMobileType.Checked = False
-        ElseIf vSoftware IsNot Nothing AndAlso vSoftware.StationType = "Eclipse" Then
+        ElseIf vStation IsNot Nothing AndAlso vStation.StationType = "Eclipse" Then
             chkMobileType.Checked = False
             chkHerculesType.Checked = False
             chkPortalType.Checked = False
             chkEclipseType.Checked = True
-        ElseIf vSoftware IsNot Nothing AndAlso vSoftware.StationType = "Mobile" Then
+        ElseIf vStation IsNot Nothing AndAlso vStation.StationType = "Mobile" Then
             chkMobileType.Checked = True
             chkHerculesType.Checked = False
             chkPortalType.Checked = False
@@ -197,16 +195,16 @@ Public Class frmEditStation
         'using the validation object:
         '-----------------------------------------------------------------------------
 
-        mvValidator.AddCustomRegEx(txtName, vSoftware.Name, VALID_NAME_REGEX, True)
+        mvValidator.AddCustomRegEx(txtName, vStation.Name, VALID_NAME_REGEX, True)
         ' The description uses the name pattern: it must start with a letter and be at most 18
         ' characters, matching txtDescription.MaxLength.
-        mvValidator.AddCustomRegEx(txtDescription, vSoftware.Description, VALID_NAME_REGEX, True)
-        mvValidator.AddIPAddress(txtIPAddress, vSoftware.IPAddress)
-        mvValidator.AddCustom(rtxActivationKey, vSoftware.ActivationKey, AddressOf ValidateActivationKey, True)
-        mvValidator.AddCustomRegEx(rtxLicenseKey, vSoftware.LicenseKey, VALID_LICENSEKEY_REGEX, True)
+        mvValidator.AddCustomRegEx(txtDescription, vStation.Description, VALID_NAME_REGEX, True)
+        mvValidator.AddIPAddress(txtIPAddress, vStation.IPAddress)
+        mvValidator.AddCustom(rtxActivationKey, vStation.ActivationKey, AddressOf ValidateActivationKey, True)
+        mvValidator.AddCustomRegEx(rtxLicenseKey, vStation.LicenseKey, VALID_LICENSEKEY_REGEX, True)
         ' An edited station shows its stored duplicate time; a new one, or one stored outside
         ' nudDuplicate's 4..86400, keeps the designer value of 300.
-        If vSoftware.TagMgrDupTime >= nudDuplicate.Minimum AndAlso vSoftware.TagMgrDupTime <= nudDuplicate.Maximum Then nudDuplicate.Value = vSoftware.TagMgrDupTime
+        If vStation.TagMgrDupTime >= nudDuplicate.Minimum AndAlso vStation.TagMgrDupTime <= nudDuplicate.Maximum Then nudDuplicate.Value = vStation.TagMgrDupTime
 
     End Sub
 
@@ -221,11 +219,7 @@ Public Class frmEditStation
             ' rtxActivationKey.Text as it stands, saves the key without surrounding whitespace.
             Ctrl.Text = key
 
-            If Not String.IsNullOrEmpty(GetStationTypeFromKey(key)) Then
-                Return True
-            Else
-                Return False
-            End If
+            Return Not String.IsNullOrEmpty(GetStationTypeFromKey(key))
         End If
     End Function
 

@@ -449,10 +449,10 @@ Public Class frmEditStations
     ''' This is a linear search over a fresh database list. The first station whose Name matches is
     ''' returned.
     ''' </summary>
-    Private Function GetStationConfig(sStnNumber As String) As StationMaster
+    Private Function GetStationConfig(sStnName As String) As StationMaster
         Dim vStationList As List(Of StationMaster) = DBManager.GetStationList
         For Each stnTemp In vStationList
-            If (stnTemp.Name = sStnNumber) Then
+            If (stnTemp.Name = sStnName) Then
                 Return stnTemp
             End If
         Next

@@ -308,16 +308,16 @@ Public Class frmMain
 
 #Region "Station Event Method(s)"
 
-    Private Sub lcStationEvent(ByVal Event_Renamed As StationEventType, ByVal Station As StationInfo)
+    Private Sub lcStationEvent(ByVal EventType As StationEventType, ByVal Station As StationInfo)
         Try
 
             ' Decide to what form thread we should marshall the event.  
             ' Always do a BeginInvoke to avoid the possibility of a deadlock.
 
             If Me.InvokeRequired Then
-                Me.BeginInvoke(New StationChangedDelegate(AddressOf lcStationEvent), Event_Renamed, Station)
+                Me.BeginInvoke(New StationChangedDelegate(AddressOf lcStationEvent), EventType, Station)
             Else
-                Select Case Event_Renamed
+                Select Case EventType
                     ' Added events are ignored. Visual Basic cases do not fall through, so they
                     ' never reach the ConnectionStatusChanged branch. New rows come only from the upsert in
                     ' UpdateStnInGrdView.
@@ -334,7 +334,7 @@ Public Class frmMain
                 End Select
             End If
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.Err, "lcStationEvent {0}: {1}", Event_Renamed, ex)
+            AppLogger.LogMsg(LogLevel.Err, "lcStationEvent {0}: {1}", EventType, ex)
         End Try
     End Sub
 
@@ -470,7 +470,7 @@ Public Class frmMain
             GridRow.Tag = StnMaster.Name
             RowCells(NameCol).Value = StnMaster.Name
             RowCells(DescCol).Value = StnMaster.Description
-            RowCells(IPAddressCol).value = StnMaster.IPAddress
+            RowCells(IPAddressCol).Value = StnMaster.IPAddress
 
             Me.ResumeLayout()
         End If
@@ -486,14 +486,12 @@ Public Class frmMain
 
         Me.SuspendLayout()
 
-        RowCells(IPAddressCol).value = Station.IPAddress
+        RowCells(IPAddressCol).Value = Station.IPAddress
 
         If Station.IsOnLine Then
-            ' Index 3 is IPStatusCol. These literal indices and the constants must both follow the
-            ' designer column order.
-            SetCellValueAndStyle(RowCells.Item(3), CoreUIMsgs.CoreUI_010_Online, Color.Black, Color.LimeGreen)
+            SetCellValueAndStyle(RowCells.Item(IPStatusCol), CoreUIMsgs.CoreUI_010_Online, Color.Black, Color.LimeGreen)
         Else
-            SetCellValueAndStyle(RowCells.Item(3), CoreUIMsgs.CoreUI_011_Offline, Color.White, Color.Red)
+            SetCellValueAndStyle(RowCells.Item(IPStatusCol), CoreUIMsgs.CoreUI_011_Offline, Color.White, Color.Red)
         End If
 
         Me.ResumeLayout()
@@ -515,18 +513,17 @@ Public Class frmMain
 
 
         If StnStatus.IsEnabled Then
-            ' Indices 4 and 5 are EnabledCol and StatusCol. Both columns are hidden in the
-            ' designer, so these values are stored but not shown until the columns are made
-            ' visible.
-            SetCellValueAndStyle(rowCells(4), CoreUIMsgs.CoreUI_012_Enabled, Color.Black, Color.LimeGreen)
+            ' Both columns are hidden in the designer, so these values are stored but not shown
+            ' until the columns are made visible.
+            SetCellValueAndStyle(rowCells(EnabledCol), CoreUIMsgs.CoreUI_012_Enabled, Color.Black, Color.LimeGreen)
         Else
-            SetCellValueAndStyle(rowCells(4), CoreUIMsgs.CoreUI_013_Disabled, Color.White, Color.Red)
+            SetCellValueAndStyle(rowCells(EnabledCol), CoreUIMsgs.CoreUI_013_Disabled, Color.White, Color.Red)
         End If
 
         If StnStatus.IsRunning Then
-            SetCellValueAndStyle(rowCells(5), CoreUIMsgs.CoreUI_014_Running, Color.Black, Color.LimeGreen)
+            SetCellValueAndStyle(rowCells(StatusCol), CoreUIMsgs.CoreUI_014_Running, Color.Black, Color.LimeGreen)
         Else
-            SetCellValueAndStyle(rowCells(5), CoreUIMsgs.CoreUI_015_NotRunning, Color.White, Color.Red)
+            SetCellValueAndStyle(rowCells(StatusCol), CoreUIMsgs.CoreUI_015_NotRunning, Color.White, Color.Red)
         End If
         Me.ResumeLayout()
 
@@ -542,9 +539,9 @@ Public Class frmMain
 
         ' The Enabled cell keeps its last text and is only greyed out, while the Status cell text
         ' is cleared.
-        SetCellStyle(rowCells.Item(4), Color.Black, Color.LightGray)
+        SetCellStyle(rowCells.Item(EnabledCol), Color.Black, Color.LightGray)
 
-        SetCellValueAndStyle(rowCells.Item(5), Nothing, Color.Black, Color.LightGray)
+        SetCellValueAndStyle(rowCells.Item(StatusCol), Nothing, Color.Black, Color.LightGray)
 
         Me.ResumeLayout()
 
@@ -583,9 +580,8 @@ Public Class frmMain
         Dim RowIndx As Integer
 
         For RowIndx = 0 To dgvStationStatus.Rows.Count - 1
-            If dgvStationStatus.Rows(RowIndx).Cells(0).Value.ToString.Trim = StationName.Trim Then
-                GetRowIndxForStnByName = RowIndx
-                Exit Function
+            If dgvStationStatus.Rows(RowIndx).Cells(NameCol).Value.ToString.Trim = StationName.Trim Then
+                Return RowIndx
             End If
         Next
 
@@ -594,7 +590,7 @@ Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Rows are found by comparing the Name cell (index 0) with the given ID, so a row matches only
+    ''' Rows are found by comparing the Name cell (NameCol) with the given ID, so a row matches only
     ''' when its Name text equals that ID. Every row's Name cell must hold a value, or ToString
     ''' throws. The scan is linear, so refreshing 50 stations costs up to 2,500 comparisons.
     ''' </summary>
@@ -602,7 +598,7 @@ Public Class frmMain
         Dim GridRow As DataGridViewRow
 
         For Each GridRow In Me.dgvStationStatus.Rows
-            If GridRow.Cells(0).Value.ToString = UnqID Then Return GridRow
+            If GridRow.Cells(NameCol).Value.ToString = UnqID Then Return GridRow
         Next
         Return Nothing
     End Function
@@ -791,10 +787,10 @@ Public Class frmMain
         If connected = True Then
             mnuToolsEditStations.Enabled = True
 
-            Dim System As List(Of ServiceStatus) = mCoreUIClientControl.GetServiceStatuses
+            Dim Statuses As List(Of ServiceStatus) = mCoreUIClientControl.GetServiceStatuses
 
-            If System IsNot Nothing Then
-                For Each Status As ServiceStatus In System
+            If Statuses IsNot Nothing Then
+                For Each Status As ServiceStatus In Statuses
                     ' Each call reads the full status list again.
                     lcServiceStateChanged(Status)
                 Next

@@ -32,7 +32,7 @@ Friend Class ControlApp
 
     ' Closes the SplashScreen.
     Public Shared Sub CloseSplashScreen()
-        If Not _app.SplashScreen Is Nothing Then
+        If _app.SplashScreen IsNot Nothing Then
             If _app.SplashScreen.InvokeRequired Then
                 _app.SplashScreen.Invoke(New MethodInvoker(AddressOf ControlApp.CloseSplashScreen))
             Else

@@ -46,8 +46,7 @@ Public Class SvcMain
             AppLogger.LogMsgUncond(LogLevel.Info, "Starting CabinetTrack Core Service")
             ' The first message above goes to whatever loggers existed before this point. From
             ' here on, only the Windows event log logger receives messages.
-            AppLogger.Clear()
-            AppLogger.Add(New WindowsEventLogLogger(LogLevel.Info, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
+            InitializeLogging(LogLevel.Info)
 
             AppLogger.LogMsgUncond(LogLevel.Info, "CabinetTrack Core Service Version {1}", My.Application.Info.Title, My.Application.Info.Version.ToString)
 
